@@ -308,7 +308,7 @@ Imports Mellaria.SAF.ServFunctions
     ''' For example, "CPMOVEMENT.NAME" has its dot at 11, so field "CPMOVEMENT" receives "NAME".
     ''' "A.B.C" passes "B.C" on to field "A".
     ''' </summary>
-    Private Property ISAFObject_Item(pIndex As String) As Object Implements ISAFObject.Item
+    Private Property ISAFObject_Item(pIndex As String) As Object Implements ISAFObject.Field
         Get
             'MERGE BEGIN
             ISAFObject_Item = mData.Field(pIndex)

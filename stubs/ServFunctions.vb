@@ -1,0 +1,104 @@
+' Stand-in for the host's service functions (ServFunctions): the helpers the plug-in classes call
+' unqualified. A Module, so that its members are reached through the namespace import alone.
+Imports System.Globalization
+Imports Mellaria.SAF.SAFTypeLibNET
+Imports Mellaria.SAF.SAFParamsTypeLib
+
+Namespace Mellaria.SAF.ServFunctions
+
+    Public Module SAFServFunctions
+
+        ''' <summary>The node params.name (the node itself for ""), or its child index: 1 and "1" are one
+        ''' key, and a number with no such key is the n-th child.</summary>
+        Private Function ParamsNode(ByVal params As ISAFParams, ByVal name As String, ByVal index As Object, ByVal create As Boolean) As SAFParams
+            Dim node = DirectCast(params, SAFParams)
+            If name <> "" Then node = node.Child(name, create)
+            If node Is Nothing OrElse index Is Nothing Then Return node
+            Dim sub1 = node.Child(CStr(index), create)
+            If sub1 Is Nothing AndAlso IsNumeric(index) AndAlso CInt(index) >= 1 AndAlso CInt(index) <= node.Children.Count Then
+                sub1 = node.Children(CInt(index) - 1)
+            End If
+            Return sub1
+        End Function
+
+        Public Property ParamsValue(ByVal params As ISAFParams, ByVal name As String, Optional ByVal index As Object = Nothing) As Object
+            Get
+                Dim node = ParamsNode(params, name, index, False)
+                Return If(node Is Nothing, Nothing, node.Value)
+            End Get
+            Set(ByVal value As Object)
+                ParamsNode(params, name, index, True).Value = value
+            End Set
+        End Property
+
+        ''' <summary>The node name, whose For Each gives its indexed children; empty when missing.</summary>
+        Public Function ParamsObject(ByVal params As ISAFParams, ByVal name As String, Optional ByVal index As Object = Nothing) As ISAFParams
+            Return If(ParamsNode(params, name, index, False), New SAFParams With {.Name = name})
+        End Function
+
+        Public Function ParamsCount(ByVal params As ISAFParams, ByVal name As String) As Integer
+            Dim node = ParamsNode(params, name, Nothing, False)
+            Return If(node Is Nothing, 0, node.Children.Count)
+        End Function
+
+        ''' <summary>A quoted date literal: the day, with its time, or its last second.</summary>
+        Public Function SQLDate(ByVal value As Object, Optional ByVal withTime As Boolean = False, Optional ByVal endOfDay As Boolean = False) As String
+            Dim d As Date = If(value Is Nothing, Date.MinValue, CDate(value))
+            Dim format As String = If(endOfDay, "yyyy-MM-dd 23:59:59", If(withTime, "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd"))
+            Return "'" & d.ToString(format, CultureInfo.InvariantCulture) & "'"
+        End Function
+
+        Public Function SQLDouble(ByVal value As Object) As String
+            Return Convert.ToString(If(value, 0), CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>Rounds half away from zero.</summary>
+        Public Function Round(ByVal value As Object, Optional ByVal digits As Integer = 0) As Double
+            Return CDbl(Math.Round(CDec(If(value, 0)), digits, MidpointRounding.AwayFromZero))
+        End Function
+
+        Public Function RunQuery(ByVal connect As ISAFConnect, ByVal sql As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function ExistsTable(ByVal connect As ISAFConnect, ByVal tableName As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function SQLDelete(ByVal connect As ISAFConnect, ByVal sql As String, Optional ByVal options As SQLExecuteEnum = 0) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function CountCABalance(ByVal connect As ISAFConnect, ByVal idCRCapitalAssets As Object, ByVal idCADocRow As Object, ByVal toDate As Date, ByRef iBasicCost As Decimal, ByRef iBasicCostRef As Decimal, ByRef iDepreciatedCost As Decimal, ByRef iDepreciatedCostRef As Decimal) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetDXCode(ByVal obj As ISAFObject, ByVal prefix As String) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function CheckUniqueFields(ByVal obj As ISAFObject) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function CheckIDFields(ByVal obj As ISAFObject) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function SwitchCurFields(ByVal connect As ISAFConnect, ByVal tableName As String, ByVal params As ISAFParams, ByVal filter As String) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetTableFilter(ByVal connect As ISAFConnect, ByVal tableName As String, ByVal flag1 As Boolean, ByVal text As String, ByVal flag2 As Boolean, ByVal flag3 As Boolean) As String
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function FillCodes(ByVal obj As ISAFObject) As Boolean
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function AggrRec(ByVal obj As ISAFObject, ByVal id As Integer, ByRef params As ISAFParams) As Boolean
+            Throw New NotImplementedException()
+        End Function
+    End Module
+End Namespace
