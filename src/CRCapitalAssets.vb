@@ -440,12 +440,12 @@ Implements ISAFObject
     wError = SAFServFunctions.CheckUniqueFields(mData)
 
     ' A duplicate cancels the pending edit and writes the message to the inner object's error
-    ' description. This class's own ATT_ERRORS_DESCRIPTION getter returns mErrorDescription, which
-    ' only IsValid sets.
+    ' description and to mErrorDescription, which this class's ATT_ERRORS_DESCRIPTION getter returns.
     If wError <> "" Then
       ISAFObject_CancelUpdate()
       mData.Attributes(ISAFObjectAttributeEnum.ATT_ISSILENT) = False
       mData.Attributes(ISAFObjectAttributeEnum.ATT_ERRORS_DESCRIPTION) = wError
+      mErrorDescription = wError
       Return False
     End If
 

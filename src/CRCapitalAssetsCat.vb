@@ -245,6 +245,7 @@ Public Class CRCapitalAssetsCat
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.sCANCELED) = False
             mData.Attributes(ISAFObjectAttributeEnum.sINVALID_REASON) = resu
+            mErrorDescription = resu
             Return False
         Else
             Dim vResult As Boolean = mData.Update()

@@ -3,6 +3,7 @@
 Imports System.Globalization
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Mellaria.SAF.SAFParamsTypeLib
+Imports Mellaria.SAF.Host
 
 Namespace Mellaria.SAF.ServFunctions
 
@@ -58,15 +59,25 @@ Namespace Mellaria.SAF.ServFunctions
         End Function
 
         Public Function RunQuery(ByVal connect As ISAFConnect, ByVal sql As String) As Boolean
-            Throw New NotImplementedException()
+            Try
+                DirectCast(connect, SAFConnection).Query(sql)
+                Return True
+            Catch ex As Npgsql.PostgresException
+                Return False
+            End Try
         End Function
 
         Public Function ExistsTable(ByVal connect As ISAFConnect, ByVal tableName As String) As Boolean
-            Throw New NotImplementedException()
+            Return DirectCast(connect, SAFConnection).Scalar("SELECT to_regclass(lower($1))::text", tableName) IsNot Nothing
         End Function
 
         Public Function SQLDelete(ByVal connect As ISAFConnect, ByVal sql As String, Optional ByVal options As SQLExecuteEnum = 0) As Boolean
-            Throw New NotImplementedException()
+            Try
+                connect.ExecuteSQL(sql, options)
+                Return True
+            Catch ex As Npgsql.PostgresException
+                Return False
+            End Try
         End Function
 
         Public Function CountCABalance(ByVal connect As ISAFConnect, ByVal idCRCapitalAssets As Object, ByVal idCADocRow As Object, ByVal toDate As Date, ByRef iBasicCost As Decimal, ByRef iBasicCostRef As Decimal, ByRef iDepreciatedCost As Decimal, ByRef iDepreciatedCostRef As Decimal) As Boolean
@@ -74,11 +85,22 @@ Namespace Mellaria.SAF.ServFunctions
         End Function
 
         Public Function GetDXCode(ByVal obj As ISAFObject, ByVal prefix As String) As String
-            Throw New NotImplementedException()
+            Return prefix & Guid.NewGuid().ToString("N")
         End Function
 
         Public Function CheckUniqueFields(ByVal obj As ISAFObject) As String
-            Throw New NotImplementedException()
+            Dim connect = DirectCast(obj.SAFConnect, SAFConnection)
+            Dim defs = DirectCast(obj.Parent.Attributes(SAFDataObject.OaIndexDefinitions), SAFParams)
+            For Each def As SAFParams In defs
+                If Not CBool(If(ParamsValue(def, "Unique"), False)) Then Continue For
+                Dim names = def.Children.Where(Function(c) c.Name.StartsWith("Field_", StringComparison.OrdinalIgnoreCase)).Select(Function(c) CStr(c.Value)).ToList()
+                Dim values = names.Select(Function(n) obj.Field(n)).Append(If(obj.Field("ID"), 0)).ToArray()
+                Dim where = String.Join(" AND ", names.Select(Function(n, i) n & " = $" & (i + 1)))
+                If connect.Scalar("SELECT 1 FROM " & obj.Parent.SAFType & " WHERE " & where & " AND ID <> $" & values.Length & " LIMIT 1", values) IsNot Nothing Then
+                    Return connect.Parent.Translate("Err_NotUnique", 2, 1) & ": " & String.Join(", ", names)
+                End If
+            Next
+            Return ""
         End Function
 
         Public Function CheckIDFields(ByVal obj As ISAFObject) As Boolean
@@ -98,7 +120,22 @@ Namespace Mellaria.SAF.ServFunctions
         End Function
 
         Public Function AggrRec(ByVal obj As ISAFObject, ByVal id As Integer, ByRef params As ISAFParams) As Boolean
-            Throw New NotImplementedException()
+            Dim connect = DirectCast(obj.SAFConnect, SAFConnection)
+            Dim target = CInt(Val(ParamsValue(params, "TargetID")))
+            If id = target Then Return True
+            Try
+                If connect.Scalar("SELECT 1 FROM " & obj.Parent.SAFType & " WHERE ID = $1", target) Is Nothing Then Return False
+                Dim backLinks = DirectCast(obj.Parent.Attributes(SAFDataObject.OaBackLinks), Object(,))
+                For i = 0 To backLinks.GetUpperBound(0)
+                    If ExistsTable(connect, CStr(backLinks(i, 0))) Then
+                        connect.Execute("UPDATE " & CStr(backLinks(i, 0)) & " SET " & CStr(backLinks(i, 1)) & " = $1 WHERE " & CStr(backLinks(i, 1)) & " = $2", target, id)
+                    End If
+                Next
+                connect.Execute("DELETE FROM " & obj.Parent.SAFType & " WHERE ID = $1", id)
+                Return True
+            Catch ex As Npgsql.PostgresException
+                Return False
+            End Try
         End Function
     End Module
 End Namespace
