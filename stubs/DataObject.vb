@@ -44,6 +44,10 @@ Namespace Mellaria.SAF.Host
             mConnect = connect
         End Sub
 
+        ''' <summary>For a host object created by ProgId, connected afterwards.</summary>
+        Protected Sub New()
+        End Sub
+
         Public Property Parent As ISAFObject Implements ISAFObject.Parent
         Public Property Tag As Object Implements ISAFObject.Tag
 
@@ -303,13 +307,13 @@ Namespace Mellaria.SAF.Host
         ''' <summary>Inserts the new record with an ID from the shared sequence, or updates the current
         ''' one by ID; then rereads it. A refused statement answers False with its text.</summary>
         Public Function Update() As Boolean Implements ISAFObject.Update
-            If mEdit Is Nothing Then Return True
             Try
                 If CBool(If(Attributes(OaLinkedFields), False)) Then
                     For Each linkedObject In mLinks.Values
-                        linkedObject.Update()
+                        If Not linkedObject.Update() Then Return False
                     Next
                 End If
+                If mEdit Is Nothing Then Return True
                 Dim names As New List(Of String), values As New List(Of Object)
                 For Each kv In mEdit
                     If kv.Key.Equals("ID", StringComparison.OrdinalIgnoreCase) Then Continue For
@@ -401,7 +405,7 @@ Namespace Mellaria.SAF.Host
         ' ---- Commands ----
 
         ''' <summary>"UpdateTableStruc" builds the tables and views from the layout; other names do nothing.</summary>
-        Public Function Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
+        Public Overridable Function Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
             If name.Equals("UpdateTableStruc", StringComparison.OrdinalIgnoreCase) AndAlso params IsNot Nothing Then
                 Select Case CStr(ParamsValue(params, "Action"))
                     Case "Update_Table" : UpdateTable()

@@ -33,3 +33,20 @@ Public Module Db
         Return connect.Scalar(sql, values)
     End Function
 End Module
+
+Public Module Documents
+    ''' <summary>The error number a refused delete raises, 0 when it went through.</summary>
+    Public Function DeleteError(ByVal connect As SAFConnection, ByVal type As String, ByVal id As Integer) As Integer
+        Try
+            Assert.True(connect.Parent.InitObject(type, "", "ID=" & id).Delete())
+            Return 0
+        Catch ex As Exception
+            Return Err().Number
+        End Try
+    End Function
+
+    ''' <summary>Edits a record through the example's save, with a callback answering yes or no.</summary>
+    Public Function Edit(ByVal connect As SAFConnection, ByVal type As String, ByVal id As Integer, ByVal callback As ISAFCallback, ByVal ParamArray values() As String) As Integer
+        Return Example.Program.Save(connect.Parent.InitObject(type, "", "ID=" & id), Db.Pairs(values), False, callback)
+    End Function
+End Module
