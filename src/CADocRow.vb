@@ -445,6 +445,15 @@ Errors:
         End With
         fields.Add(field)
 
+        ' CalculateMovementAmounts sums and writes BasicCostBase beside BasicCost and BasicCostRef.
+        field = fields.newField()
+        With field
+            .Name = "BASICCOSTBASE"
+            .FType = SAFDataType.IT_CY
+            .Attributes(ISAFFieldAttributeEnum.HideNullValue) = True
+        End With
+        fields.Add(field)
+
         field = fields.newField()
         With field
             .Name = "BASICCOST"
