@@ -34,8 +34,8 @@ Public Class CPMovement
         Dim I As Short
         Dim SAFCallBack As ISAFCallback = Nothing
 
-        ' The result stays False on every path. The outcome goes back through pParams instead:
-        ' ReturnID when the report was built, Cancelled when the callback asked to stop.
+        ' The result is True once the report is built and False on every other path. The outcome
+        ' also goes back through pParams: ReturnID when built, Cancelled when the callback stopped it.
         MakeReport = CType(False, Object)
         On Error GoTo ErrorHandler
         ' The callback is optional; every notification below is skipped when it is absent.
@@ -310,6 +310,7 @@ NoCADocRows:
                 ' Reached only when the With block finished without jumping away; every earlier
                 ' GoTo leaves Completed False.
                 Completed = True
+                MakeReport = True
             Case Else
         End Select
 

@@ -130,17 +130,17 @@ Public Class CPReport
                 ' Names are upper-cased, and Option Compare Text makes the comparisons below
                 ' case-insensitive, so mixed-case literals match names such as CRCASSETSIDS.
                 I = UCase(Fld.Name)
-                ' Record links and system fields are skipped. Every other field is normalized by
-                ' IDList, and an empty list adds no filter.
+                ' Record links and system fields are skipped. Every other field whose name ends in IDs
+                ' is normalized by IDList; the rest, and an empty list, add no filter.
                 If (Fld.FType <> SAFDataType.saFld_RECORD) And Not (I = "ID") And Not (I = "SYS_FLAGS") And Not (I = "DocDate") And Not (I = "IDSAFUSER") And Not (I = "IDSAFShortCut") And Not (I = "IDSAFForms") Then
-                    Buf1 = IDList(Trim(.Field(I)))
+                    Buf1 = If(Right(I, 3) = "IDs", IDList(Trim(.Field(I))), "")
                     If Buf1 <> "" Then
                         ' Named fields are tested before the generic suffixes, and "CatIDs" before
                         ' "IDs", because each of these names would also match a shorter suffix.
                         If I = "CRCAssetsIDs" Then
                             AssetFilter = AssetFilter & " AND R.IDCRCapitalAssets IN (" & Buf1 & ")"
                             AssetFilterX = AssetFilterX & " AND X.IDCRCapitalAssets IN (" & Buf1 & ")"
-                        ElseIf I = "WorkerIDs" Then
+                        ElseIf I = "WorkerIDs" Or I = "EREmployeeIDs" Then
                             ReceiverFilter = ReceiverFilter & " AND R.IDReceiverWorker IN (" & Buf1 & ")"
                         ElseIf I = "DRStoreIDs" Then
                             ReceiverFilter = ReceiverFilter & " AND R.IDReceiverStore IN (" & Buf1 & ")"
@@ -158,7 +158,7 @@ Public Class CPReport
                             ' No X clause is added here. The X rows are joined to R on the same
                             ' ID, so R's clause already limits them.
                             AssetFilter = AssetFilter & " AND EXISTS (SELECT * FROM CRCapitalAssets CRA WHERE CRA.ID=R.IDCRCapitalAssets AND CRA.IDCRCapitalAssetsCat IN (" & Buf1 & "))"
-                        ElseIf I = "WorkerCatIDs" Then
+                        ElseIf I = "WorkerCatIDs" Or I = "EREmployeeCatIDs" Then
                             ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM EREmployeeCatRel ECR WHERE ECR.IDEREmployee=R.IDReceiverWorker AND ECR.IDEREmployeeCat IN (" & Buf1 & "))"
                         ElseIf I = "PartnerCatIDs" Then
                             ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRCompanyCatRel PCR WHERE PCR.IDGRCompany=D.IDPartner AND PCR.IDGRCompanyCat IN (" & Buf1 & "))"

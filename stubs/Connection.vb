@@ -109,6 +109,20 @@ Namespace Mellaria.SAF.Host
                 sql = Regex.Replace(sql, "\bnvarchar\b", "varchar", RegexOptions.IgnoreCase)
                 sql = Regex.Replace(sql, "\bmoney\b", "numeric(19,4)", RegexOptions.IgnoreCase)
             End If
+            ' UPDATE a SET ... FROM T a, U b / FROM T a INNER JOIN U b ON c: the target table moves up.
+            m = Regex.Match(sql, "^\s*UPDATE\s+(\w+)\s+SET\s+(.*?)\s+FROM\s+(.*?)\s+WHERE\s+(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            If m.Success Then
+                Dim target = m.Groups(1).Value, where = m.Groups(4).Value
+                Dim join = Regex.Match(m.Groups(3).Value, "^(\w+\s+(\w+))\s+INNER\s+JOIN\s+(.*?)\s+ON\s+(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                Dim tables = m.Groups(3).Value.Split(","c).Select(Function(t) t.Trim()).ToList()
+                Dim own = tables.Find(Function(t) Regex.IsMatch(t, "^\w+\s+" & target & "$", RegexOptions.IgnoreCase))
+                If join.Success AndAlso join.Groups(2).Value.Equals(target, StringComparison.OrdinalIgnoreCase) Then
+                    sql = "UPDATE " & join.Groups(1).Value & " SET " & m.Groups(2).Value & " FROM " & join.Groups(3).Value & " WHERE " & join.Groups(4).Value & " AND " & where
+                ElseIf own IsNot Nothing Then
+                    tables.Remove(own)
+                    sql = "UPDATE " & own & " SET " & m.Groups(2).Value & " FROM " & String.Join(", ", tables) & " WHERE " & where
+                End If
+            End If
             ' Index names are per schema in PostgreSQL: leave the naming to it.
             sql = Regex.Replace(sql, "^\s*CREATE\s+INDEX\s+\w+\s+ON\s+", "CREATE INDEX ON ", RegexOptions.IgnoreCase)
             Return sql

@@ -104,19 +104,65 @@ Namespace Mellaria.SAF.ServFunctions
         End Function
 
         Public Function CheckIDFields(ByVal obj As ISAFObject) As Boolean
-            Throw New NotImplementedException()
+            For Each f As SAFField In obj.Fields
+                If CBool(f.Attributes(SAFDataObject.FaForeignKey)) AndAlso Not f.IsLink Then
+                    Dim v = obj.Field(f.Name)
+                    If v IsNot Nothing AndAlso (CStr(v).Trim() = "" OrElse (IsNumeric(v) AndAlso CDbl(v) = 0)) Then obj.Field(f.Name) = Nothing
+                End If
+            Next
+            Return True
         End Function
 
         Public Function SwitchCurFields(ByVal connect As ISAFConnect, ByVal tableName As String, ByVal params As ISAFParams, ByVal filter As String) As Boolean
-            Throw New NotImplementedException()
+            Dim db = DirectCast(connect, SAFConnection)
+            Dim mode = ParamsValue(params, "CurrencyMode")
+            If mode Is Nothing AndAlso tableName.EndsWith("Row", StringComparison.OrdinalIgnoreCase) Then
+                mode = db.Scalar("SELECT CurrencyMode FROM " & tableName.Substring(0, tableName.Length - 3) & " WHERE ID = $1", CInt(ParamsValue(params, "ID", "1")))
+            End If
+            Dim suffix = If(String.Equals(CStr(mode), "Ref", StringComparison.OrdinalIgnoreCase), "REF", "BASE")
+            Dim columns = db.Query("SELECT upper(column_name) FROM information_schema.columns WHERE table_schema = current_schema() AND table_name = lower($1)", tableName).
+                Rows.Cast(Of System.Data.DataRow)().Select(Function(r) CStr(r(0))).ToList()
+            Dim amounts = columns.Where(Function(c) columns.Contains(c & "BASE") AndAlso columns.Contains(c & "REF")).ToList()
+            If amounts.Count = 0 Then Return True
+            Try
+                db.Execute("UPDATE " & tableName & " SET " & String.Join(", ", amounts.Select(Function(c) c & " = " & c & suffix)) & " WHERE " & filter)
+                Return True
+            Catch ex As Npgsql.PostgresException
+                Return False
+            End Try
         End Function
 
         Public Function GetTableFilter(ByVal connect As ISAFConnect, ByVal tableName As String, ByVal flag1 As Boolean, ByVal text As String, ByVal flag2 As Boolean, ByVal flag3 As Boolean) As String
-            Throw New NotImplementedException()
+            Return ""
+        End Function
+
+        ''' <summary>Each *CODES field, from the *IDS field and the register it lists.</summary>
+        Private ReadOnly CodeSources As Dictionary(Of String, Tuple(Of String, String)) = MakeCodeSources()
+
+        Private Function MakeCodeSources() As Dictionary(Of String, Tuple(Of String, String))
+            Dim result As New Dictionary(Of String, Tuple(Of String, String)) From {
+                {"WORKERCODES", Tuple.Create("WORKERIDS", "EREmployee")}, {"STORECODES", Tuple.Create("DRSTOREIDS", "DRStore")},
+                {"PROJECTCODES", Tuple.Create("GRPROJECTIDS", "GRProject")}, {"PARTNERCODES", Tuple.Create("PARTNERIDS", "GRCompany")},
+                {"EMPLOYEECODES", Tuple.Create("EREMPLOYEEIDS", "EREmployee")}, {"DEPARTMENTCODES", Tuple.Create("GRDEPARTMENTIDS", "GRDepartment")},
+                {"CRCASSETSCODES", Tuple.Create("CRCASSETSIDS", "CRCapitalAssets")}, {"COMPANYCODES", Tuple.Create("GRCOMPANYIDS", "GRCompany")},
+                {"ARTICLECODES", Tuple.Create("GRARTICLEIDS", "GRArticle")}}
+            For n = 1 To 5
+                result("AREGISTER" & n & "CODES") = Tuple.Create("GAREGISTER" & n & "IDS", "GARegister" & n)
+                result("BREGISTER" & n & "CODES") = Tuple.Create("GBREGISTER" & n & "IDS", "GBRegister" & n)
+            Next
+            Return result
         End Function
 
         Public Function FillCodes(ByVal obj As ISAFObject) As Boolean
-            Throw New NotImplementedException()
+            Dim db = DirectCast(obj.SAFConnect, SAFConnection)
+            For Each kv In CodeSources
+                If DirectCast(obj.Fields, SAFFields).Item(kv.Key) Is Nothing Then Continue For
+                Dim idList As String = CStr(obj.Field(kv.Value.Item1) & "")
+                Dim ids = idList.Split(","c).Where(Function(x) IsNumeric(x)).Select(Function(x) CInt(x)).ToArray()
+                Dim codes = ids.Select(Function(i) CStr(db.Scalar("SELECT Code FROM " & kv.Value.Item2 & " WHERE ID = $1", i))).Where(Function(c) c IsNot Nothing)
+                obj.Field(kv.Key) = String.Join(",", codes)
+            Next
+            Return obj.Update()
         End Function
 
         Public Function AggrRec(ByVal obj As ISAFObject, ByVal id As Integer, ByRef params As ISAFParams) As Boolean
