@@ -417,13 +417,13 @@ Namespace Mellaria.SAF.Host
 
         Private ReadOnly Property ViewQuery As String
             Get
-                Return CStr(If(mAttributes.ContainsKey(OaViewQuery), mAttributes(OaViewQuery), ""))
+                Return CStr(If(Attributes(OaViewQuery), ""))
             End Get
         End Property
 
         Private ReadOnly Property SelectTarget As String
             Get
-                Return CStr(If(mAttributes.ContainsKey(OaSelectTarget), mAttributes(OaSelectTarget), ""))
+                Return CStr(If(Attributes(OaSelectTarget), ""))
             End Get
         End Property
 

@@ -139,6 +139,17 @@ CREATE OR REPLACE FUNCTION year(d timestamp) RETURNS integer LANGUAGE sql IMMUTA
     SELECT extract(year FROM d)::integer
 $$;
 
+-- T-SQL's cast of a date to int: days since 1900-01-01, rounded.
+CREATE OR REPLACE FUNCTION days1900(d timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS $$
+    SELECT round(extract(epoch FROM d - timestamp '1900-01-01') / 86400)::integer
+$$;
+DO $$
+BEGIN
+    IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = 'timestamp'::regtype AND casttarget = 'integer'::regtype) THEN
+        CREATE CAST (timestamp AS integer) WITH FUNCTION days1900(timestamp);
+    END IF;
+END $$;
+
 -- after the tables
 -- Per asset its latest document row, by DocDate then ID.
 CREATE OR REPLACE VIEW C_LastCARow AS

@@ -81,7 +81,20 @@ Namespace Mellaria.SAF.ServFunctions
         End Function
 
         Public Function CountCABalance(ByVal connect As ISAFConnect, ByVal idCRCapitalAssets As Object, ByVal idCADocRow As Object, ByVal toDate As Date, ByRef iBasicCost As Decimal, ByRef iBasicCostRef As Decimal, ByRef iDepreciatedCost As Decimal, ByRef iDepreciatedCostRef As Decimal) As Boolean
-            Throw New NotImplementedException()
+            Dim db = DirectCast(connect, SAFConnection)
+            If CInt(If(idCRCapitalAssets, 0)) = 0 Then Return False
+            Dim cost = "COALESCE(SUM(CASE X.DocName WHEN 'CDMovement' THEN 0 WHEN 'CDConsumption' THEN -COALESCE(X.{0}, 0) ELSE COALESCE(X.{0}, 0) END), 0)"
+            Dim depreciation = "COALESCE(SUM(CASE WHEN X.DocName = 'CDMovement' THEN 0 WHEN X.DocName IN ('CDAmortizing', 'CDConsumption') THEN -COALESCE(X.{0}, 0) ELSE COALESCE(X.{0}, 0) END), 0)"
+            Dim sums = db.Query("SELECT " & String.Format(cost, "BasicCost") & ", " & String.Format(cost, "BasicCostRef") & ", " &
+                String.Format(depreciation, "DepreciatedCost") & ", " & String.Format(depreciation, "DepreciatedCostRef") &
+                " FROM CADocRow A LEFT JOIN CADocRow X ON X.IDCRCapitalAssets = $1 AND (X.DocDate < A.DocDate OR (X.DocDate = A.DocDate AND X.ID < A.ID))" &
+                If(toDate = #12/30/1899#, "", " AND X.DocDate <= $3") & " WHERE A.ID = $2 GROUP BY A.ID", CInt(idCRCapitalAssets), CInt(idCADocRow), toDate)
+            If sums.Rows.Count = 0 Then Return False
+            iBasicCost = CDec(sums.Rows(0)(0))
+            iBasicCostRef = CDec(sums.Rows(0)(1))
+            iDepreciatedCost = CDec(sums.Rows(0)(2))
+            iDepreciatedCostRef = CDec(sums.Rows(0)(3))
+            Return True
         End Function
 
         Public Function GetDXCode(ByVal obj As ISAFObject, ByVal prefix As String) As String

@@ -1,6 +1,6 @@
 ' Stand-in for the host's database setup and structure update: the host's own objects from
 ' Schema.sql, then UpdateTableStruc with Action "Update_Table" and then "Update_View" on every
-' business class, as the host's structure update runs it.
+' business class, as the host's structure update runs it; then it records the version applied.
 Imports System.IO
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Mellaria.SAF.ServFunctions
@@ -8,6 +8,9 @@ Imports Mellaria.SAF.ServFunctions
 Namespace Mellaria.SAF.Host
 
     Public Module DatabaseSetup
+
+        ''' <summary>The structure version the classes' conversions bring a database to.</summary>
+        Public Const StructureVersion As Integer = 39238
 
         Public Sub Run(ByVal connect As SAFConnection)
             Dim schema As String
@@ -23,6 +26,7 @@ Namespace Mellaria.SAF.Host
             StructureUpdate(connect, objects, "Update_Table")
             connect.Execute(parts(1))
             StructureUpdate(connect, objects, "Update_View")
+            connect.SetOption(0, "Database", "LastStrucChange", StructureVersion)
         End Sub
 
         Private Sub StructureUpdate(ByVal connect As SAFConnection, ByVal objects As List(Of ISAFObject), ByVal action As String)

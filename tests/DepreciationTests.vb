@@ -81,27 +81,18 @@ Public Class DepreciationTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub TheChargeStopsAtTheRemainingValue()
+    <Theory>
+    <InlineData("1000", "500", "150", "75", "100", "2023-03-31", False, "2023-01-31 83.33/41.67 1000 150/75 w/", "2023-02-28 66.67/33.33 1000 66.67/33.33 w/")>
+    <InlineData("7408.20", "7408.20", "7408.20", "7408.20", "20", "2023-01-31", True, "2023-01-31 123.45/123.47 7408 7408.2/7408.2 w/")>
+    Public Sub TheChargeStopsAtTheRemainingValueAndIsApproximatedToFiveCents(ByVal cost As String, ByVal costRef As String, ByVal left As String, ByVal leftRef As String,
+            ByVal rate As String, ByVal docDate As String, ByVal approximated As Boolean, ByVal ParamArray expected() As String)
         Using connect = Db.Fresh()
             connect.Execute("INSERT INTO BRAccountingYear (AccYearBegin) VALUES ('2023-01-01')")
-            Db.Add(connect, "CADocRow", "IDCADocument=" & Db.Add(connect, "CDReceipts", "DocDate=2023-01-10"), "DocName=CDReceipts", "DocDate=2023-01-10", "IDCRCapitalAssets=100", "DepreciationBegin=C", "BaseQuantity=1",
-                   "BasicCost=1000", "BasicCostRef=500", "DepreciatedCost=150", "DepreciatedCostRef=75", "DepreciationRate=100")
-            Dim doc = Db.Add(connect, "CDAmortizing", "DocDate=2023-03-31")
-            Amortize(connect, doc, Nothing)
-            Assert.Equal({"2023-01-31 83.33/41.67 1000 150/75 w/", "2023-02-28 66.67/33.33 1000 66.67/33.33 w/"}, Rows(connect, doc))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub AnApproximatedChargeIsRoundedToFiveCents()
-        Using connect = Db.Fresh()
-            connect.Execute("INSERT INTO BRAccountingYear (AccYearBegin) VALUES ('2023-01-01')")
-            Db.Add(connect, "CADocRow", "IDCADocument=" & Db.Add(connect, "CDReceipts", "DocDate=2023-01-10"), "DocName=CDReceipts", "DocDate=2023-01-10", "IDCRCapitalAssets=100", "DepreciationBegin=C", "BaseQuantity=1",
-                   "BasicCost=7408.20", "BasicCostRef=7408.20", "DepreciatedCost=7408.20", "DepreciatedCostRef=7408.20", "DepreciationRate=20")
-            Dim doc = Db.Add(connect, "CDAmortizing", "DocDate=2023-01-31")
-            Amortize(connect, doc, Nothing, "IsApproximated=True")
-            Assert.Equal({"2023-01-31 123.45/123.47 7408 7408.2/7408.2 w/"}, Rows(connect, doc))
+            Db.Add(connect, "CADocRow", "IDCADocument=" & Db.Add(connect, "CDReceipts", "DocDate=2023-01-10"), "DocName=CDReceipts", "DocDate=2023-01-10", "IDCRCapitalAssets=100",
+                   "DepreciationBegin=C", "BaseQuantity=1", "BasicCost=" & cost, "BasicCostRef=" & costRef, "DepreciatedCost=" & left, "DepreciatedCostRef=" & leftRef, "DepreciationRate=" & rate)
+            Dim doc = Db.Add(connect, "CDAmortizing", "DocDate=" & docDate)
+            Amortize(connect, doc, Nothing, "IsApproximated=" & approximated)
+            Assert.Equal(expected, Rows(connect, doc))
         End Using
     End Sub
 
