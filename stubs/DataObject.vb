@@ -359,10 +359,12 @@ Namespace Mellaria.SAF.Host
             MoveTo(pos)
         End Sub
 
-        ''' <summary>A value in the column's type; "" and Nothing are NULL.</summary>
+        ''' <summary>A value in the column's type; Nothing, and "" outside the text columns, are NULL.</summary>
         Private Shared Function ToDb(ByVal fld As SAFField, ByVal value As Object) As Object
-            If IsEmpty(value) AndAlso Not (fld IsNot Nothing AndAlso ColumnType(fld).StartsWith("varchar") AndAlso TypeOf value Is String) Then Return DBNull.Value
+            If value Is Nothing OrElse value Is DBNull.Value Then Return DBNull.Value
             If fld Is Nothing Then Return value
+            If CInt(fld.FType) = 8 OrElse CInt(fld.FType) = 9 Then Return CStr(value)
+            If TypeOf value Is String AndAlso CStr(value) = "" Then Return DBNull.Value
             Select Case CInt(fld.FType)
                 Case 3, 4 : Return CInt(value)
                 Case 5, 6, 13, 14 : Return CDec(value)
