@@ -98,6 +98,16 @@ Namespace Mellaria.SAF.Host
             Return cmd
         End Function
 
+        ''' <summary>A table's columns (lower case) with their default expressions, in their order.</summary>
+        Public Function ColumnDefaults(ByVal table As String) As Dictionary(Of String, String)
+            Dim result As New Dictionary(Of String, String)
+            For Each row As DataRow In Query("SELECT column_name, column_default FROM information_schema.columns " &
+                    "WHERE table_schema = current_schema() AND table_name = lower($1) ORDER BY ordinal_position", table).Rows
+                result(CStr(row(0))) = If(row(1) Is DBNull.Value, Nothing, CStr(row(1)))
+            Next
+            Return result
+        End Function
+
         ''' <summary>The T-SQL forms PostgreSQL rejects, rewritten.</summary>
         Public Shared Function ToPostgres(ByVal sql As String) As String
             Dim m = Regex.Match(sql, "^\s*SELECT\s+TOP\s+(\d+)\s+(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)

@@ -479,28 +479,18 @@ Namespace Mellaria.SAF.Host
         End Sub
 
         Private Function InsertFrom(ByVal table As String) As String
-            Dim cols = ColumnDefaults(table)
+            Dim cols = mConnect.ColumnDefaults(table)
             Return "INSERT INTO " & table & " (" & String.Join(", ", cols.Keys) & ") VALUES (" &
                 String.Join(", ", cols.Select(Function(c) If(c.Value Is Nothing, "NEW." & c.Key, "COALESCE(NEW." & c.Key & ", " & c.Value & ")"))) & "); "
         End Function
 
         Private Function UpdateFrom(ByVal table As String, ByVal key As String) As String
-            Return "UPDATE " & table & " SET " & String.Join(", ", ColumnDefaults(table).Keys.Select(Function(c) c & " = NEW." & c)) &
+            Return "UPDATE " & table & " SET " & String.Join(", ", mConnect.ColumnDefaults(table).Keys.Select(Function(c) c & " = NEW." & c)) &
                 " WHERE " & key & " = OLD." & key & "; "
         End Function
 
-        ''' <summary>The table's columns (lower case) with their default expressions.</summary>
-        Private Function ColumnDefaults(ByVal table As String) As Dictionary(Of String, String)
-            Dim result As New Dictionary(Of String, String)
-            For Each row As DataRow In mConnect.Query("SELECT column_name, column_default FROM information_schema.columns " &
-                    "WHERE table_schema = current_schema() AND table_name = lower($1) ORDER BY ordinal_position", table).Rows
-                result(CStr(row(0))) = If(row(1) Is DBNull.Value, Nothing, CStr(row(1)))
-            Next
-            Return result
-        End Function
-
         Private Function Columns(ByVal table As String) As HashSet(Of String)
-            Return New HashSet(Of String)(ColumnDefaults(table).Keys)
+            Return New HashSet(Of String)(mConnect.ColumnDefaults(table).Keys)
         End Function
 
         ''' <summary>The column of a field; a not-null field the database fills gets its default.</summary>

@@ -53,15 +53,10 @@ Namespace Mellaria.SAF.Host
                 "SELECT $1, $1, DocDate, IDPartner, IDGRCompany, PartnerName FROM GDocument WHERE ID = $2 RETURNING ID", targetDoc, id)
             If newID Is Nothing Then Return Nothing
             Connect.Execute("INSERT INTO GDocRel (SessionID, PrevDocName, NextDocName, IDPrevDoc, IDNextDoc) VALUES (0, $1, $2, $3, $4)", sourceDoc, targetDoc, id, newID)
-            If ExistsColumn(sourceDoc, "ID" & targetDoc) Then
+            If Connect.ColumnDefaults(sourceDoc).ContainsKey(("ID" & targetDoc).ToLowerInvariant()) Then
                 Connect.Execute("UPDATE " & sourceDoc & " SET ID" & targetDoc & " = $1 WHERE ID = $2", newID, id)
             End If
             Return newID
-        End Function
-
-        Private Function ExistsColumn(ByVal table As String, ByVal column As String) As Boolean
-            Return Connect.Scalar("SELECT 1 FROM information_schema.columns WHERE table_schema = current_schema() " &
-                                  "AND table_name = lower($1) AND column_name = lower($2)", table, column) IsNot Nothing
         End Function
     End Class
 End Namespace

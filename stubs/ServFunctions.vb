@@ -132,10 +132,9 @@ Namespace Mellaria.SAF.ServFunctions
             If mode Is Nothing AndAlso tableName.EndsWith("Row", StringComparison.OrdinalIgnoreCase) Then
                 mode = db.Scalar("SELECT CurrencyMode FROM " & tableName.Substring(0, tableName.Length - 3) & " WHERE ID = $1", CInt(ParamsValue(params, "ID", "1")))
             End If
-            Dim suffix = If(String.Equals(CStr(mode), "Ref", StringComparison.OrdinalIgnoreCase), "REF", "BASE")
-            Dim columns = db.Query("SELECT upper(column_name) FROM information_schema.columns WHERE table_schema = current_schema() AND table_name = lower($1)", tableName).
-                Rows.Cast(Of System.Data.DataRow)().Select(Function(r) CStr(r(0))).ToList()
-            Dim amounts = columns.Where(Function(c) columns.Contains(c & "BASE") AndAlso columns.Contains(c & "REF")).ToList()
+            Dim suffix = If(String.Equals(CStr(mode), "Ref", StringComparison.OrdinalIgnoreCase), "ref", "base")
+            Dim columns = db.ColumnDefaults(tableName).Keys.ToList()
+            Dim amounts = columns.Where(Function(c) columns.Contains(c & "base") AndAlso columns.Contains(c & "ref")).ToList()
             If amounts.Count = 0 Then Return True
             Try
                 db.Execute("UPDATE " & tableName & " SET " & String.Join(", ", amounts.Select(Function(c) c & " = " & c & suffix)) & " WHERE " & filter)
