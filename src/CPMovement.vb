@@ -361,12 +361,29 @@ Cancelled:
 
     End Function
 
+    ''' <summary>
+    ''' Reloads the record named by the "ID" param and sets "ReturnID" when FillCodes returns True.
+    ''' Always returns Nothing.
+    ''' </summary>
     Function AfterUpdate(ByRef pParams As SAFParamsTypeLib.ISAFParams) As Object
-
+        Dim RS As ISAFObject
+        AfterUpdate = Nothing
+        RS = mSAFConnect.Parent.InitObject(SAFType, "", "ID=" & ParamsValue(pParams, "ID", "1"), "", SAFRecordSetType.saRecOpenDynamicReadOnly)
+        If FillCodes(RS) Then
+            ParamsValue(pParams, "ReturnID") = RS.Field("ID")
+        End If
+        RS = Nothing
     End Function
 
+    ''' <summary>
+    ''' Calls SwitchCurFields for this movement's rows and ignores every error. Always returns
+    ''' Nothing.
+    ''' </summary>
     Function SwitchBaseRefFields(ByRef pParams As SAFParamsTypeLib.ISAFParams) As Object
-
+        On Error Resume Next
+        Dim IDMovement As Integer
+        IDMovement = ParamsValue(pParams, "ID", "1")
+        SwitchCurFields(mSAFConnect, "CPMovementRow", pParams, "IDCPMovement=" & IDMovement)
     End Function
 
     ''' <summary>

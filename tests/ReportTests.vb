@@ -1,5 +1,5 @@
 ' The reports: CPReport's asset state on the worked examples, its currency switch and codes, and
-' CPMovement's movement list with its filters; the row objects read through their links.
+' CPMovement's movement list with its filters and codes; the row objects read through their links.
 Public Class ReportTests
 
     ''' <summary>A callback that answers every notice, but refuses the given step notice.</summary>
@@ -214,6 +214,17 @@ Public Class ReportTests
             Assert.True(CBool(ParamsValue(params, "Cancelled")))
             Assert.Equal("", Listed(connect))
             Assert.DoesNotContain("3", cancel.Trace)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SavingAMovementListFillsItsCodes()
+        Using connect = Db.Fresh()
+            connect.Execute("INSERT INTO CRCapitalAssets (ID, Code) VALUES (1, 'A1'), (2, 'A2'); INSERT INTO EREmployee (ID, Code) VALUES (7, 'W7')")
+            Dim movement = Db.Add(connect, "CPMovement", "CDReceipts=True", "CRCAssetsIDs=1,2", "WorkerIDs=7")
+            Assert.Equal("A1,A2 W7", CStr(Db.Value(connect, "SELECT CRCAssetsCodes || ' ' || WorkerCodes FROM CPMovement WHERE ID = $1", movement)))
+            Assert.Equal(0, Edit(connect, "CPMovement", movement, Nothing, "CRCAssetsIDs=2"))
+            Assert.Equal("A2", CStr(Db.Value(connect, "SELECT CRCAssetsCodes FROM CPMovement WHERE ID = $1", movement)))
         End Using
     End Sub
 
