@@ -53,8 +53,8 @@ Public Class CADocRow
         ' comparison below then uses that value.
         If IsDate(SAFServFunctions.ParamsValue(pParams, "DocDate")) Then HermesDocDate = SAFServFunctions.ParamsValue(pParams, "DocDate")
 
-        ' Any failure from here jumps to the cleanup at Errors. Fields already assigned stay on
-        ' the current row unsaved, and the caller is not told.
+        ' Any failure from here jumps to the cleanup at Errors, which cancels the fields already
+        ' assigned and raises the failure again to the caller.
         On Error GoTo Errors
 
         With mData
@@ -138,12 +138,19 @@ Public Class CADocRow
                 .Update()
             End If
         End With
-' Reached both on success and on failure. Errors raised after this point are ignored.
+' Reached both on success and on failure. Errors raised during the cleanup are ignored.
 Errors:
+        Dim ErrNumber As Integer = Err.Number
+        Dim ErrDescription As String = Err.Description
         On Error Resume Next
 
 
         dao = Nothing
+        If ErrNumber <> 0 Then
+            mData.CancelUpdate()
+            On Error GoTo 0
+            Err.Raise(ErrNumber, , ErrDescription)
+        End If
     End Function
     ''' <summary>
     ''' Converts data from older table layouts. The caller invokes it with Action "Update_Table" and

@@ -179,9 +179,9 @@ Imports Mellaria.SAF.SAFTypeLibNET
         ' Recreation is offered only to callers that passed a CallBack. Without one, the method
         ' ends after the shared step.
         If lCallBack IsNot Nothing Then
-            ' Looks at the first document linked after this ID, of any type: neither document name
-            ' is filtered here. When nothing is linked, EOF is true and nothing more happens.
-            lrs = mSAFConnect.Parent.InitObject("SELECT TOP 1 D.ID, D.IDGRCompany, D.IDPartner, D.IsCertified FROM GDocument D INNER JOIN GDocRel REL ON D.ID=REL.IDNextDoc WHERE REL.IDPrevDoc=" & CStr(lID), , , , SAFRecordSetType.la_ForwardOnly)
+            ' Looks at the first SDInvoice linked after this ID. When none is linked, EOF is true
+            ' and nothing more happens.
+            lrs = mSAFConnect.Parent.InitObject("SELECT TOP 1 D.ID, D.IDGRCompany, D.IDPartner, D.IsCertified FROM GDocument D INNER JOIN GDocRel REL ON D.ID=REL.IDNextDoc WHERE REL.NextDocName=N'SDInvoice' AND REL.IDPrevDoc=" & CStr(lID), , , , SAFRecordSetType.la_ForwardOnly)
             If Not lrs.EOF Then
                 ' A certified linked document is never recreated; the user only gets a warning.
                 If lrs.Field("ISCertified") Then

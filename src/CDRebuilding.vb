@@ -173,10 +173,10 @@ Public Class CDRebuilding
         lGDocument.Execute("AfterUpdate", pParams)
 
         If Not lCallBack Is Nothing Then
-            ' This finds a document that follows this one through GDocRel, with this ID as
+            ' This finds a PDInvoice that follows this one through GDocRel, with this ID as
             ' IDPrevDoc. Because of TOP 1, only one such document is examined even when several
             ' exist.
-            lRSet = mSAFConnect.Parent.InitObject("SELECT TOP 1 D.ID, D.IDGRCompany, D.IDPartner, D.IsCertified FROM GDocument D INNER JOIN GDocRel REL ON D.ID=REL.IDNextDoc WHERE REL.IDPrevDoc=" & CStr(lID), "", "", "", SAFRecordSetType.SAFNonUpdateable)
+            lRSet = mSAFConnect.Parent.InitObject("SELECT TOP 1 D.ID, D.IDGRCompany, D.IDPartner, D.IsCertified FROM GDocument D INNER JOIN GDocRel REL ON D.ID=REL.IDNextDoc WHERE REL.NextDocName=N'PDInvoice' AND REL.IDPrevDoc=" & CStr(lID), "", "", "", SAFRecordSetType.SAFNonUpdateable)
             If Not lRSet.EOF Then
 
                 ' A certified follower is never recreated; the user is only told why.

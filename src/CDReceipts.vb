@@ -202,11 +202,10 @@ Public Class CDReceipts
         If Not lCallBack Is Nothing Then
             Dim lData1 As ISAFObject
 
-            ' Takes the first next document linked from this ID through GDocRel, whatever its
-            ' document type.
+            ' Takes the first PDInvoice linked from this ID through GDocRel.
             lData1 = mSAFConnect.Parent.InitObject("SELECT TOP 1 D.ID, D.IDGRCompany, D.IDPartner, D.IsCertified FROM GDocument D" & _
                            " INNER JOIN GDocRel REL ON D.ID=REL.IDNextDoc" & _
-                           " WHERE REL.IDPrevDoc=" & lID, "", "", "", SAFRecordSetType.SAFRSKeyset)
+                           " WHERE REL.NextDocName=N'PDInvoice' AND REL.IDPrevDoc=" & lID, "", "", "", SAFRecordSetType.SAFRSKeyset)
 
             If Not lData1.EOF Then
                 ' A certified next document is never recreated. The user only gets an exclamation
