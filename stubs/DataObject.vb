@@ -12,7 +12,7 @@ Namespace Mellaria.SAF.Host
     Public Class SAFDataObject
         Implements ISAFObject
 
-        ' The members the code pins or groups (../shared/design/enums.md), under plain names.
+        ' The members the code pins or groups, under plain names.
         Public Const FaNotNull As ISAFFieldAttributeEnum = 3
         Public Const FaForeignKey As ISAFFieldAttributeEnum = 4
         Public Const IxPrimary As IndexTypeEnum = 2

@@ -1,5 +1,5 @@
 ' Stand-in for the host's type library (SAFTypeLibNET): the interfaces the plug-in classes implement
-' and call, and the let_ forms of the COM property Let. Signatures follow ../shared/design/typelib.md.
+' and call, and the let_ forms of the COM property Let.
 Imports Mellaria.SAF.SAFParamsTypeLib
 
 Namespace Mellaria.SAF.SAFTypeLibNET
