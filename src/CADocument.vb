@@ -92,8 +92,6 @@ Public Class CADocument
     Public Function UpdateTableStruc(ByRef pParams As ISAFParams)
 
         Dim vValue As Integer
-        Dim vResult As Object
-        vResult = Nothing
         ' A stored value of 0 skips the migration, as does any value of 37573 or more. Only
         ' databases whose recorded structure change falls between these values are touched.
         vValue = CInt(mSAFConnect.GetOption(0, "Database", "LastStrucChange", 0, False)) 'Do not translate
@@ -114,7 +112,7 @@ Public Class CADocument
         ' The base structure update always runs, after the option migration, whatever branch was
         ' taken above. The return value is always Nothing.
         mData.Execute("UpdateTableStruc", pParams, 0)
-        Return vResult
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -1738,7 +1736,6 @@ Public Class CADocument
 
 	Private Function Update() As Boolean Implements SAFTypeLibNET.ISAFObject.Update
 		Dim vIsNew As Boolean
-		Dim vResult As Boolean
 		' The new-record flag must be read before mData.Update, since the check only applies to
 		' inserts.
 		vIsNew = mData.Attributes(ISAFObjectAttributeEnum.SAFIsNew)
@@ -1749,8 +1746,7 @@ Public Class CADocument
 				mData.Field("PartnerAddr") = " " 'Do not translate
 			End If
 		End If
-		vResult = mData.Update
-		Update = vResult
+		Update = mData.Update
 	End Function
 
 	Private Function CancelUpdate() As Boolean Implements SAFTypeLibNET.ISAFObject.CancelUpdate

@@ -72,22 +72,22 @@ Public Class CDAmortizing
             End If
         End With
 		
-		Dim SAFServer As ISAFObject = mSAFConnect.Parent.NewObject("GDocument")
-		Dim SAFParams As ISAFParams = mSAFConnect.Parent.newISAFParams
+		Dim lGDocument As ISAFObject = mSAFConnect.Parent.NewObject("GDocument")
+		Dim lParams As ISAFParams = mSAFConnect.Parent.newISAFParams
 		
-		ParamsValue(SAFParams, "DocObj") = mData
+		ParamsValue(lParams, "DocObj") = mData
 		
 		' On failure, pending edits are dropped and the simultaneous-updating flag is cleared
 		' before returning False.
-		If Not CBool(SAFServer.Execute("DocUpdate", SAFParams, 0)) Then
+		If Not CBool(lGDocument.Execute("DocUpdate", lParams, 0)) Then
 			ISAFObject_CancelUpdate()
 			mData.let_Attributes(ISAFObjectAttributeEnum.censorSimultaneousUpdatingFlag, False)
 			ISAFObject_Update = False
 			Exit Function
 		End If
 		
-		SAFParams = Nothing
-		SAFServer = Nothing
+		lParams = Nothing
+		lGDocument = Nothing
 		
 		' A GUID is assigned once, when the record has none; later saves keep it.
 		If CStr(mData.Field("DocGUID")) = "" Then

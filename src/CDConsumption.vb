@@ -75,14 +75,14 @@ Imports Mellaria.SAF.SAFTypeLibNET
     ''' False and False is returned without calling mData.Update.
     ''' </summary>
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-        Dim lGDSign As Boolean
+        Dim lIsCreated As Boolean
         Dim lDocObj As ISAFObject
         Dim lParams As SAFParamsTypeLib.ISAFParams
 
         ' Only a record being created is touched here; an edited record keeps whatever PartnerName
         ' it holds, including an empty one.
-        lGDSign = mData.Attributes(ISAFObjectAttributeEnum.la_IsCreated)
-        If lGDSign Then
+        lIsCreated = mData.Attributes(ISAFObjectAttributeEnum.la_IsCreated)
+        If lIsCreated Then
             ' An empty partner name becomes a single space. PARTNERNAME is declared NotNull in
             ' InitFields.
             If CStr(mData.Field("PartnerName")) = "" Then

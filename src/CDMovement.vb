@@ -80,18 +80,17 @@ Public Class CDMovement
     ''' returned, so mData.Update never runs on that path.
     ''' </summary>
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-        Dim lRet As Boolean
         Dim lDoc As ISAFObject
         Dim lp As ISAFParams
-        Dim lOrganizSum As Boolean
+        Dim lIsCreated As Boolean
 
         '----------------------------------------------------------------------------
         ' IF PARTNER IS NULL THEN PUT SPACE
         '   BECAUSE WHEN ODDINGDOC SOURCE OF GDOCUMENT IS NULL ERRROR APPEARED
         '   SAFFinDocument 1836
         '----------------------------------------------------------------------------
-        lOrganizSum = mData.Attributes(SAFOrganizSumConfirm)
-        If lOrganizSum Then
+        lIsCreated = mData.Attributes(SAFOrganizSumConfirm)
+        If lIsCreated Then
             If CStr(mData.Field("PartnerName")) = "" Then mData.let_Field("PartnerName", " ")
         End If
 
@@ -113,11 +112,9 @@ Public Class CDMovement
         ' DocGUID is filled only when empty, so an existing GUID is kept across saves. It is set
         ' after DocUpdate and before mData.Update, so the new value is written by this same save.
         ' NewGuid.ToString gives the 36-character hyphenated form of 8-4-4-4-12 hex digits.
-        If CStr(mData.Field("DocGUID")) = "" Then mData.let_Field("DocGUID", CStr(System.Guid.NewGuid.ToString))
+        If CStr(mData.Field("DocGUID")) = "" Then mData.let_Field("DocGUID", System.Guid.NewGuid.ToString)
 
-        lRet = mData.Update()
-
-        Return lRet
+        Return mData.Update()
     End Function
 
     ''' <summary>

@@ -36,7 +36,7 @@ Public Class CPMovement
 
         ' The result is True once the report is built and False on every other path. The outcome
         ' also goes back through pParams: ReturnID when built, Cancelled when the callback stopped it.
-        MakeReport = CType(False, Object)
+        MakeReport = False
         On Error GoTo ErrorHandler
         ' The callback is optional; every notification below is skipped when it is absent.
         If pParams.Exists("CallBack") Then SAFCallBack = CType(ParamsValue(pParams, "CallBack"), ISAFCallback)
@@ -45,7 +45,7 @@ Public Class CPMovement
             Call SAFCallBack.Notify(1001, enuSAFNotifies.SAFNotifyProgress, "", 4)
         End If
         Dim selISAFObject As ISAFObject
-        Dim strPartnerFilter As String
+        Dim strFilter As String
 
         ' Without an ID parameter no query runs, and the flow falls through to the error message.
         Select Case ParamsCount(pParams, "ID")
@@ -55,7 +55,7 @@ Public Class CPMovement
                 ' value raises and goes to ErrorHandler instead of reaching the query. The record
                 ' is opened read-only because it is only used to read criteria.
                 selISAFObject = mSAFConnect.Parent.InitObject("SELECT * FROM CPMovement WHERE ID = " & CLng(ParamsValue(pParams, "ID", "1")), "", "", "", SAFRecordSetType.SAFReadOnly)
-                strPartnerFilter = ""
+                strFilter = ""
                 With selISAFObject
                     ' If no record has this ID, the code leaves with Completed False, so the error
                     ' message is shown and no rows are deleted.
@@ -80,19 +80,19 @@ Public Class CPMovement
                     ' Converting to Integer turns a True flag into -1, and any non-zero value
                     ' selects the document type.
                     If CType(.Field("CDReceipts"), Integer) Then
-                        strPartnerFilter = "'CDReceipts',"
+                        strFilter = "'CDReceipts',"
                     End If
                     If CType(.Field("CDMovement"), Integer) Then
-                        strPartnerFilter = strPartnerFilter & "'CDMovement',"
+                        strFilter = strFilter & "'CDMovement',"
                     End If
                     If CType(.Field("CDRebuilding"), Integer) Then
-                        strPartnerFilter = strPartnerFilter & "'CDRebuilding',"
+                        strFilter = strFilter & "'CDRebuilding',"
                     End If
                     If CType(.Field("CDConsumption"), Integer) Then
-                        strPartnerFilter = strPartnerFilter & "'CDConsumption',"
+                        strFilter = strFilter & "'CDConsumption',"
                     End If
                     If CType(.Field("CDAmortizing"), Integer) Then
-                        strPartnerFilter = strPartnerFilter & "'CDAmortizing',"
+                        strFilter = strFilter & "'CDAmortizing',"
                     End If
 
                     ' Every clause added after this one starts with " AND ", so the DocName list
@@ -100,9 +100,9 @@ Public Class CPMovement
                     ' space because it is appended straight after "WHERE". Example:
                     ' "'CDReceipts','CDMovement'," loses its last comma and becomes " R.DocName IN
                     ' ('CDReceipts','CDMovement')".
-                    If strPartnerFilter <> "" Then
-                        strPartnerFilter = Left(strPartnerFilter, Len(strPartnerFilter) - 1)
-                        strPartnerFilter = " R.DocName IN (" & strPartnerFilter & ")"
+                    If strFilter <> "" Then
+                        strFilter = Left(strFilter, Len(strFilter) - 1)
+                        strFilter = " R.DocName IN (" & strFilter & ")"
                     Else
                         If Not SAFCallBack Is Nothing Then
 
@@ -117,7 +117,7 @@ Public Class CPMovement
                     ' the date filter to apply; with only one bound the rows are not filtered by
                     ' date at all. BETWEEN includes both end dates.
                     If CType(.Field("DocBegDate"), Date) > #1/1/1900# And CType(.Field("DocEndDate"), Date) > #1/1/1900# Then
-                        strPartnerFilter = strPartnerFilter & " AND R.DocDate BETWEEN " & SQLDate(.Field("DocBegDate"), False, False) & " AND " & SQLDate(.Field("DocEndDate"), False, False)
+                        strFilter = strFilter & " AND R.DocDate BETWEEN " & SQLDate(.Field("DocBegDate"), False, False) & " AND " & SQLDate(.Field("DocEndDate"), False, False)
                     End If
                     ' In each criterion group only one form applies, in this order: explicit ID
                     ' list, then category ID list, then category name. A filled ID list makes the
@@ -127,39 +127,39 @@ Public Class CPMovement
 
                         ' Explicit asset IDs win over asset categories. Categories are matched
                         ' through CRCapitalAssets.IDCRCapitalAssetsCat of the row's asset.
-                        strPartnerFilter = strPartnerFilter & " AND R.IDCRCapitalAssets IN (" & IDList(.Field("CRCAssetsIDs")) & ")"
+                        strFilter = strFilter & " AND R.IDCRCapitalAssets IN (" & IDList(.Field("CRCAssetsIDs")) & ")"
 
                     ElseIf Trim(CType(.Field("CRCAssetsCatIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT * FROM CRCapitalAssets CA WHERE R.IDCRCapitalAssets = CA.ID AND CA.IDCRCapitalAssetsCat IN (" & IDList(.Field("CRCAssetsCatIDs")) & "))"
+                        strFilter = strFilter & " AND EXISTS (SELECT * FROM CRCapitalAssets CA WHERE R.IDCRCapitalAssets = CA.ID AND CA.IDCRCapitalAssetsCat IN (" & IDList(.Field("CRCAssetsCatIDs")) & "))"
 
                     End If
                     If Trim(CType(.Field("PartnerIDs"), String)) <> "" Then
                         ' Partner criteria test GDocument.IDPartner of the row's document, while
                         ' the company criteria below test GDocument.IDGRCompany. Both resolve
                         ' categories through GRCompanyCatRel.
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD WHERE CD.ID = R.IDCADocument AND CD.IDPartner IN (" & IDList(.Field("PartnerIDs")) & "))"
+                        strFilter = strFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD WHERE CD.ID = R.IDCADocument AND CD.IDPartner IN (" & IDList(.Field("PartnerIDs")) & "))"
                     ElseIf Trim(CType(.Field("PartnerCatIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, GRCompanyCatRel REL WHERE CD.ID = R.IDCADocument AND CD.IDPartner = REL.IDGRCompany AND REL.IDGRCompanyCat IN (" & IDList(.Field("PartnerCatIDs")) & "))"
+                        strFilter = strFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, GRCompanyCatRel REL WHERE CD.ID = R.IDCADocument AND CD.IDPartner = REL.IDGRCompany AND REL.IDGRCompanyCat IN (" & IDList(.Field("PartnerCatIDs")) & "))"
 
                     ElseIf Trim(CType(.Field("PartnerCtgr"), String)) <> "" Then
 
                         ' Category names go in as SQL string literals with single quotes doubled,
                         ' e.g. A'B is written as 'A''B'. The match is on CAT.Category equal to the
                         ' trimmed name.
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, GRCompanyCatRel REL, GRCompanyCat CAT WHERE CD.ID = R.IDCADocument AND CD.IDPartner = REL.IDGRCompany AND REL.IDGRCompanyCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("PartnerCtgr"), String)), "'", "''") & "')"
+                        strFilter = strFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, GRCompanyCatRel REL, GRCompanyCat CAT WHERE CD.ID = R.IDCADocument AND CD.IDPartner = REL.IDGRCompany AND REL.IDGRCompanyCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("PartnerCtgr"), String)), "'", "''") & "')"
 
                     End If
                     If Trim(CType(.Field("GRCompanyIDs"), String)) <> "" Then
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD WHERE CD.ID = R.IDCADocument AND CD.IDGRCompany IN (" & IDList(.Field("GRCompanyIDs")) & "))"
+                        strFilter = strFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD WHERE CD.ID = R.IDCADocument AND CD.IDGRCompany IN (" & IDList(.Field("GRCompanyIDs")) & "))"
                     ElseIf Trim(CType(.Field("GRCompanyCatIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, GRCompanyCatRel REL WHERE CD.ID = R.IDCADocument AND CD.IDGRCompany = REL.IDGRCompany AND REL.IDGRCompanyCat IN (" & IDList(.Field("GRCompanyCatIDs")) & "))"
+                        strFilter = strFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, GRCompanyCatRel REL WHERE CD.ID = R.IDCADocument AND CD.IDGRCompany = REL.IDGRCompany AND REL.IDGRCompanyCat IN (" & IDList(.Field("GRCompanyCatIDs")) & "))"
 
                     ElseIf Trim(CType(.Field("GRCompanyCtgr"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, GRCompanyCatRel REL, GRCompanyCat CAT WHERE CD.ID = R.IDCADocument AND CD.IDGRCompany = REL.IDGRCompany AND REL.IDGRCompanyCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GRCompanyCtgr"), String)), "'", "''") & "')"
+                        strFilter = strFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, GRCompanyCatRel REL, GRCompanyCat CAT WHERE CD.ID = R.IDCADocument AND CD.IDGRCompany = REL.IDGRCompany AND REL.IDGRCompanyCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GRCompanyCtgr"), String)), "'", "''") & "')"
 
                     End If
                     If Trim(CType(.Field("GRDepartmentIDs"), String)) <> "" Then
@@ -170,44 +170,44 @@ Public Class CPMovement
                         ' so each type/column pair forms one alternative of the OR. Stores,
                         ' projects, workers, articles and both register families below follow the
                         ' same pattern.
-                        strPartnerFilter = strPartnerFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverDepartment IN (" & IDList(.Field("GRDepartmentIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderDepartment IN (" & IDList(.Field("GRDepartmentIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverDepartment IN (" & IDList(.Field("GRDepartmentIDs")) & ") OR R.IDSenderDepartment IN (" & IDList(.Field("GRDepartmentIDs")) & ")))))"
+                        strFilter = strFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverDepartment IN (" & IDList(.Field("GRDepartmentIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderDepartment IN (" & IDList(.Field("GRDepartmentIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverDepartment IN (" & IDList(.Field("GRDepartmentIDs")) & ") OR R.IDSenderDepartment IN (" & IDList(.Field("GRDepartmentIDs")) & ")))))"
 
                     ElseIf Trim(CType(.Field("GRDepartmentCatIDs"), String)) <> "" Then
 
                         ' Category filters apply the same receiver/sender rule inside EXISTS, so a
                         ' row matches when the department on the side its document type uses
                         ' belongs to one of the listed categories.
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GRDepartmentCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRDepartment = R.IDReceiverDepartment) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRDepartment = R.IDSenderDepartment) OR (R.DocName = 'CDMovement' AND (REL.IDGRDepartment = R.IDReceiverDepartment OR REL.IDGRDepartment = R.IDSenderDepartment))) AND REL.IDGRDepartmentCat IN (" & IDList(.Field("GRDepartmentCatIDs")) & ")))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM GRDepartmentCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRDepartment = R.IDReceiverDepartment) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRDepartment = R.IDSenderDepartment) OR (R.DocName = 'CDMovement' AND (REL.IDGRDepartment = R.IDReceiverDepartment OR REL.IDGRDepartment = R.IDSenderDepartment))) AND REL.IDGRDepartmentCat IN (" & IDList(.Field("GRDepartmentCatIDs")) & ")))"
 
                     ElseIf Trim(CType(.Field("GRDepartmentCtgr"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GRDepartmentCatRel REL, GRDepartmentCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRDepartment = R.IDReceiverDepartment) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRDepartment = R.IDSenderDepartment) OR (R.DocName = 'CDMovement' AND (REL.IDGRDepartment = R.IDReceiverDepartment OR REL.IDGRDepartment = R.IDSenderDepartment))) AND REL.IDGRDepartmentCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GRDepartmentCtgr"), String)), "'", "''") & "'))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM GRDepartmentCatRel REL, GRDepartmentCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRDepartment = R.IDReceiverDepartment) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRDepartment = R.IDSenderDepartment) OR (R.DocName = 'CDMovement' AND (REL.IDGRDepartment = R.IDReceiverDepartment OR REL.IDGRDepartment = R.IDSenderDepartment))) AND REL.IDGRDepartmentCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GRDepartmentCtgr"), String)), "'", "''") & "'))"
 
                     End If
                     If Trim(CType(.Field("DRStoreIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverStore IN (" & IDList(.Field("DRStoreIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderStore IN (" & IDList(.Field("DRStoreIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverStore IN (" & IDList(.Field("DRStoreIDs")) & ") OR R.IDSenderStore IN (" & IDList(.Field("DRStoreIDs")) & ")))))"
+                        strFilter = strFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverStore IN (" & IDList(.Field("DRStoreIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderStore IN (" & IDList(.Field("DRStoreIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverStore IN (" & IDList(.Field("DRStoreIDs")) & ") OR R.IDSenderStore IN (" & IDList(.Field("DRStoreIDs")) & ")))))"
 
                     ElseIf Trim(CType(.Field("DRStoreCatIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM DRStoreCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDDRStore = R.IDReceiverStore) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDDRStore = R.IDSenderStore) OR (R.DocName = 'CDMovement' AND (REL.IDDRStore = R.IDReceiverStore OR REL.IDDRStore = R.IDSenderStore))) AND REL.IDDRStoreCat IN (" & IDList(.Field("DRStoreCatIDs")) & ")))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM DRStoreCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDDRStore = R.IDReceiverStore) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDDRStore = R.IDSenderStore) OR (R.DocName = 'CDMovement' AND (REL.IDDRStore = R.IDReceiverStore OR REL.IDDRStore = R.IDSenderStore))) AND REL.IDDRStoreCat IN (" & IDList(.Field("DRStoreCatIDs")) & ")))"
 
                     ElseIf Trim(CType(.Field("DRStoreCtgr"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM DRStoreCatRel REL, DRStoreCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDDRStore = R.IDReceiverStore) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDDRStore = R.IDSenderStore) OR (R.DocName = 'CDMovement' AND (REL.IDDRStore = R.IDReceiverStore OR REL.IDDRStore = R.IDSenderStore))) AND REL.IDDRStoreCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("DRStoreCtgr"), String)), "'", "''") & "'))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM DRStoreCatRel REL, DRStoreCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDDRStore = R.IDReceiverStore) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDDRStore = R.IDSenderStore) OR (R.DocName = 'CDMovement' AND (REL.IDDRStore = R.IDReceiverStore OR REL.IDDRStore = R.IDSenderStore))) AND REL.IDDRStoreCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("DRStoreCtgr"), String)), "'", "''") & "'))"
 
                     End If
                     If Trim(CType(.Field("GRProjectIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverProject IN (" & IDList(.Field("GRProjectIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderProject IN (" & IDList(.Field("GRProjectIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverProject IN (" & IDList(.Field("GRProjectIDs")) & ") OR R.IDSenderProject IN (" & IDList(.Field("GRProjectIDs")) & ")))))"
+                        strFilter = strFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverProject IN (" & IDList(.Field("GRProjectIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderProject IN (" & IDList(.Field("GRProjectIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverProject IN (" & IDList(.Field("GRProjectIDs")) & ") OR R.IDSenderProject IN (" & IDList(.Field("GRProjectIDs")) & ")))))"
 
                     ElseIf Trim(CType(.Field("GRProjectCatIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GRProjectCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRProject = R.IDReceiverProject) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRProject = R.IDSenderProject) OR (R.DocName = 'CDMovement' AND (REL.IDGRProject = R.IDReceiverProject OR REL.IDGRProject = R.IDSenderProject))) AND REL.IDGRProjectCat IN (" & IDList(.Field("GRProjectCatIDs")) & ")))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM GRProjectCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRProject = R.IDReceiverProject) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRProject = R.IDSenderProject) OR (R.DocName = 'CDMovement' AND (REL.IDGRProject = R.IDReceiverProject OR REL.IDGRProject = R.IDSenderProject))) AND REL.IDGRProjectCat IN (" & IDList(.Field("GRProjectCatIDs")) & ")))"
 
                     ElseIf Trim(CType(.Field("GRProjectCtgr"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GRProjectCatRel REL, GRProjectCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRProject = R.IDReceiverProject) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRProject = R.IDSenderProject) OR (R.DocName = 'CDMovement' AND (REL.IDGRProject = R.IDReceiverProject OR REL.IDGRProject = R.IDSenderProject))) AND REL.IDGRProjectCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GRProjectCtgr"), String)), "'", "''") & "'))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM GRProjectCatRel REL, GRProjectCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRProject = R.IDReceiverProject) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRProject = R.IDSenderProject) OR (R.DocName = 'CDMovement' AND (REL.IDGRProject = R.IDReceiverProject OR REL.IDGRProject = R.IDSenderProject))) AND REL.IDGRProjectCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GRProjectCtgr"), String)), "'", "''") & "'))"
 
                     End If
                     If Trim(CType(.Field("EREmployeeIDs"), String)) <> "" Then
@@ -215,41 +215,41 @@ Public Class CPMovement
                         ' Employee criteria test the document's IDEREmployee. The worker criteria
                         ' below test the row's receiver and sender worker columns but share the
                         ' EREmployeeCatRel and EREmployeeCat tables.
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD WHERE CD.ID = R.IDCADocument AND CD.IDEREmployee IN (" & IDList(.Field("EREmployeeIDs")) & "))"
+                        strFilter = strFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD WHERE CD.ID = R.IDCADocument AND CD.IDEREmployee IN (" & IDList(.Field("EREmployeeIDs")) & "))"
 
                     ElseIf Trim(CType(.Field("EREmployeeCatIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, EREmployeeCatRel REL WHERE CD.ID = R.IDCADocument AND CD.IDEREmployee = REL.IDEREmployee AND REL.IDEREmployeeCat IN (" & IDList(.Field("EREmployeeCatIDs")) & "))"
+                        strFilter = strFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, EREmployeeCatRel REL WHERE CD.ID = R.IDCADocument AND CD.IDEREmployee = REL.IDEREmployee AND REL.IDEREmployeeCat IN (" & IDList(.Field("EREmployeeCatIDs")) & "))"
 
                     ElseIf Trim(CType(.Field("EREmployeeCtgr"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, EREmployeeCatRel REL, EREmployeeCat CAT WHERE CD.ID = R.IDCADocument AND CD.IDEREmployee = REL.IDEREmployee AND REL.IDEREmployeeCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("EREmployeeCtgr"), String)), "'", "''") & "')"
+                        strFilter = strFilter & " AND EXISTS (SELECT CD.ID FROM GDocument CD, EREmployeeCatRel REL, EREmployeeCat CAT WHERE CD.ID = R.IDCADocument AND CD.IDEREmployee = REL.IDEREmployee AND REL.IDEREmployeeCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("EREmployeeCtgr"), String)), "'", "''") & "')"
 
                     End If
                     If Trim(CType(.Field("WorkerIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverWorker IN (" & IDList(.Field("WorkerIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderWorker IN (" & IDList(.Field("WorkerIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverWorker IN (" & IDList(.Field("WorkerIDs")) & ") OR R.IDSenderWorker IN (" & IDList(.Field("WorkerIDs")) & ")))))"
+                        strFilter = strFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverWorker IN (" & IDList(.Field("WorkerIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderWorker IN (" & IDList(.Field("WorkerIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverWorker IN (" & IDList(.Field("WorkerIDs")) & ") OR R.IDSenderWorker IN (" & IDList(.Field("WorkerIDs")) & ")))))"
 
                     ElseIf Trim(CType(.Field("WorkerCatIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM EREmployeeCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDEREmployee = R.IDReceiverWorker) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDEREmployee = R.IDSenderWorker) OR (R.DocName = 'CDMovement' AND (REL.IDEREmployee = R.IDReceiverWorker OR REL.IDEREmployee = R.IDSenderWorker))) AND REL.IDEREmployeeCat IN (" & IDList(.Field("WorkerCatIDs")) & ")))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM EREmployeeCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDEREmployee = R.IDReceiverWorker) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDEREmployee = R.IDSenderWorker) OR (R.DocName = 'CDMovement' AND (REL.IDEREmployee = R.IDReceiverWorker OR REL.IDEREmployee = R.IDSenderWorker))) AND REL.IDEREmployeeCat IN (" & IDList(.Field("WorkerCatIDs")) & ")))"
 
                     ElseIf Trim(CType(.Field("WorkerCtgr"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM EREmployeeCatRel REL, EREmployeeCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDEREmployee = R.IDReceiverWorker) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDEREmployee = R.IDSenderWorker) OR (R.DocName = 'CDMovement' AND (REL.IDEREmployee = R.IDReceiverWorker OR REL.IDEREmployee = R.IDSenderWorker))) AND REL.IDEREmployeeCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("WorkerCtgr"), String)), "'", "''") & "'))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM EREmployeeCatRel REL, EREmployeeCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDEREmployee = R.IDReceiverWorker) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDEREmployee = R.IDSenderWorker) OR (R.DocName = 'CDMovement' AND (REL.IDEREmployee = R.IDReceiverWorker OR REL.IDEREmployee = R.IDSenderWorker))) AND REL.IDEREmployeeCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("WorkerCtgr"), String)), "'", "''") & "'))"
 
                     End If
                     If Trim(CType(.Field("GRArticleIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverArticle IN (" & IDList(.Field("GRArticleIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderArticle IN (" & IDList(.Field("GRArticleIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverArticle IN (" & IDList(.Field("GRArticleIDs")) & ") OR R.IDSenderArticle IN (" & IDList(.Field("GRArticleIDs")) & ")))))"
+                        strFilter = strFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverArticle IN (" & IDList(.Field("GRArticleIDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderArticle IN (" & IDList(.Field("GRArticleIDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverArticle IN (" & IDList(.Field("GRArticleIDs")) & ") OR R.IDSenderArticle IN (" & IDList(.Field("GRArticleIDs")) & ")))))"
 
                     ElseIf Trim(CType(.Field("GRArticleCatIDs"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GRArticleCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRArticle = R.IDReceiverArticle) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRArticle = R.IDSenderArticle) OR (R.DocName = 'CDMovement' AND (REL.IDGRArticle = R.IDReceiverArticle OR REL.IDGRArticle = R.IDSenderArticle))) AND REL.IDGRArticleCat IN (" & IDList(.Field("GRArticleCatIDs")) & ")))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM GRArticleCatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRArticle = R.IDReceiverArticle) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRArticle = R.IDSenderArticle) OR (R.DocName = 'CDMovement' AND (REL.IDGRArticle = R.IDReceiverArticle OR REL.IDGRArticle = R.IDSenderArticle))) AND REL.IDGRArticleCat IN (" & IDList(.Field("GRArticleCatIDs")) & ")))"
 
                     ElseIf Trim(CType(.Field("GRArticleCtgr"), String)) <> "" Then
 
-                        strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GRArticleCatRel REL, GRArticleCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRArticle = R.IDReceiverArticle) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRArticle = R.IDSenderArticle) OR (R.DocName = 'CDMovement' AND (REL.IDGRArticle = R.IDReceiverArticle OR REL.IDGRArticle = R.IDSenderArticle))) AND REL.IDGRArticleCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GRArticleCtgr"), String)), "'", "''") & "'))"
+                        strFilter = strFilter & " AND (EXISTS (SELECT * FROM GRArticleCatRel REL, GRArticleCat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGRArticle = R.IDReceiverArticle) OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGRArticle = R.IDSenderArticle) OR (R.DocName = 'CDMovement' AND (REL.IDGRArticle = R.IDReceiverArticle OR REL.IDGRArticle = R.IDSenderArticle))) AND REL.IDGRArticleCat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GRArticleCtgr"), String)), "'", "''") & "'))"
 
                     End If
                     ' Register criteria are built by number. For I = 3 the fields are
@@ -260,15 +260,15 @@ Public Class CPMovement
                     For I = 1 To 5
                         If Trim(CType(.Field("GARegister" & I & "IDs"), String)) <> "" Then
 
-                            strPartnerFilter = strPartnerFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverGARegister" & I & " IN (" & IDList(.Field("GARegister" & I & "IDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderGARegister" & I & " IN (" & IDList(.Field("GARegister" & I & "IDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverGARegister" & I & " IN (" & IDList(.Field("GARegister" & I & "IDs")) & ") OR R.IDSenderGARegister" & I & " IN (" & IDList(.Field("GARegister" & I & "IDs")) & ")))))"
+                            strFilter = strFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverGARegister" & I & " IN (" & IDList(.Field("GARegister" & I & "IDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderGARegister" & I & " IN (" & IDList(.Field("GARegister" & I & "IDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverGARegister" & I & " IN (" & IDList(.Field("GARegister" & I & "IDs")) & ") OR R.IDSenderGARegister" & I & " IN (" & IDList(.Field("GARegister" & I & "IDs")) & ")))))"
 
                         ElseIf Trim(CType(.Field("GARegister" & I & "CatIDs"), String)) <> "" Then
 
-                            strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GARegister" & I & "CatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGARegister" & I & " = R.IDReceiverGARegister" & I & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGARegister" & I & " = R.IDSenderGARegister" & I & ") OR (R.DocName = 'CDMovement' AND (REL.IDGARegister" & I & " = R.IDReceiverGARegister" & I & " OR REL.IDGARegister" & I & " = R.IDSenderGARegister" & I & "))) AND REL.IDGARegister" & I & "Cat IN (" & IDList(.Field("GARegister" & I & "CatIDs")) & ")))"
+                            strFilter = strFilter & " AND (EXISTS (SELECT * FROM GARegister" & I & "CatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGARegister" & I & " = R.IDReceiverGARegister" & I & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGARegister" & I & " = R.IDSenderGARegister" & I & ") OR (R.DocName = 'CDMovement' AND (REL.IDGARegister" & I & " = R.IDReceiverGARegister" & I & " OR REL.IDGARegister" & I & " = R.IDSenderGARegister" & I & "))) AND REL.IDGARegister" & I & "Cat IN (" & IDList(.Field("GARegister" & I & "CatIDs")) & ")))"
 
                         ElseIf Trim(CType(.Field("GARegister" & I & "Ctgr"), String)) <> "" Then
 
-                            strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GARegister" & I & "CatRel REL, GARegister" & I & "Cat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGARegister" & I & " = R.IDReceiverGARegister" & I & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGARegister" & I & " = R.IDSenderGARegister" & I & ") OR (R.DocName = 'CDMovement' AND (REL.IDGARegister" & I & " = R.IDReceiverGARegister" & I & " OR REL.IDGARegister" & I & " = R.IDSenderGARegister" & I & "))) AND REL.IDGARegister" & I & "Cat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GARegister" & I & "Ctgr"), String)), "'", "''") & "'))"
+                            strFilter = strFilter & " AND (EXISTS (SELECT * FROM GARegister" & I & "CatRel REL, GARegister" & I & "Cat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGARegister" & I & " = R.IDReceiverGARegister" & I & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGARegister" & I & " = R.IDSenderGARegister" & I & ") OR (R.DocName = 'CDMovement' AND (REL.IDGARegister" & I & " = R.IDReceiverGARegister" & I & " OR REL.IDGARegister" & I & " = R.IDSenderGARegister" & I & "))) AND REL.IDGARegister" & I & "Cat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GARegister" & I & "Ctgr"), String)), "'", "''") & "'))"
 
                         End If
                     Next
@@ -278,15 +278,15 @@ Public Class CPMovement
                     For I = 1 To 5
                         If Trim(CType(.Field("GBRegister" & I & "IDs"), String)) <> "" Then
 
-                            strPartnerFilter = strPartnerFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverGBRegister" & I & " IN (" & IDList(.Field("GBRegister" & I & "IDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderGBRegister" & I & " IN (" & IDList(.Field("GBRegister" & I & "IDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverGBRegister" & I & " IN (" & IDList(.Field("GBRegister" & I & "IDs")) & ") OR R.IDSenderGBRegister" & I & " IN (" & IDList(.Field("GBRegister" & I & "IDs")) & ")))))"
+                            strFilter = strFilter & " AND ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND R.IDReceiverGBRegister" & I & " IN (" & IDList(.Field("GBRegister" & I & "IDs")) & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND R.IDSenderGBRegister" & I & " IN (" & IDList(.Field("GBRegister" & I & "IDs")) & ")) OR (R.DocName = 'CDMovement' AND (R.IDReceiverGBRegister" & I & " IN (" & IDList(.Field("GBRegister" & I & "IDs")) & ") OR R.IDSenderGBRegister" & I & " IN (" & IDList(.Field("GBRegister" & I & "IDs")) & ")))))"
 
                         ElseIf Trim(CType(.Field("GBRegister" & I & "CatIDs"), String)) <> "" Then
 
-                            strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GBRegister" & I & "CatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGBRegister" & I & " = R.IDReceiverGBRegister" & I & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGBRegister" & I & " = R.IDSenderGBRegister" & I & ") OR (R.DocName = 'CDMovement' AND (REL.IDGBRegister" & I & " = R.IDReceiverGBRegister" & I & " OR REL.IDGBRegister" & I & " = R.IDSenderGBRegister" & I & "))) AND REL.IDGBRegister" & I & "Cat IN (" & IDList(.Field("GBRegister" & I & "CatIDs")) & ")))"
+                            strFilter = strFilter & " AND (EXISTS (SELECT * FROM GBRegister" & I & "CatRel REL WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGBRegister" & I & " = R.IDReceiverGBRegister" & I & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGBRegister" & I & " = R.IDSenderGBRegister" & I & ") OR (R.DocName = 'CDMovement' AND (REL.IDGBRegister" & I & " = R.IDReceiverGBRegister" & I & " OR REL.IDGBRegister" & I & " = R.IDSenderGBRegister" & I & "))) AND REL.IDGBRegister" & I & "Cat IN (" & IDList(.Field("GBRegister" & I & "CatIDs")) & ")))"
 
                         ElseIf Trim(CType(.Field("GBRegister" & I & "Ctgr"), String)) <> "" Then
 
-                            strPartnerFilter = strPartnerFilter & " AND (EXISTS (SELECT * FROM GBRegister" & I & "CatRel REL, GBRegister" & I & "Cat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGBRegister" & I & " = R.IDReceiverGBRegister" & I & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGBRegister" & I & " = R.IDSenderGBRegister" & I & ") OR (R.DocName = 'CDMovement' AND (REL.IDGBRegister" & I & " = R.IDReceiverGBRegister" & I & " OR REL.IDGBRegister" & I & " = R.IDSenderGBRegister" & I & "))) AND REL.IDGBRegister" & I & "Cat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GBRegister" & I & "Ctgr"), String)), "'", "''") & "'))"
+                            strFilter = strFilter & " AND (EXISTS (SELECT * FROM GBRegister" & I & "CatRel REL, GBRegister" & I & "Cat CAT WHERE ((R.DocName IN ('CDReceipts', 'CDRebuilding') AND REL.IDGBRegister" & I & " = R.IDReceiverGBRegister" & I & ") OR (R.DocName in('CDConsumption','CDAmortizing') AND REL.IDGBRegister" & I & " = R.IDSenderGBRegister" & I & ") OR (R.DocName = 'CDMovement' AND (REL.IDGBRegister" & I & " = R.IDReceiverGBRegister" & I & " OR REL.IDGBRegister" & I & " = R.IDSenderGBRegister" & I & "))) AND REL.IDGBRegister" & I & "Cat = CAT.ID AND CAT.Category = '" & Replace(Trim(CType(.Field("GBRegister" & I & "Ctgr"), String)), "'", "''") & "'))"
 
                         End If
                     Next
@@ -298,7 +298,7 @@ Public Class CPMovement
                     ' Every matching CADocRow row is copied under this report's ID. IDCPMovement
                     ' is the column the CPMOVEMENTROW link in InitFields queries on, so the new
                     ' rows appear as that record's children.
-                    mSAFConnect.ExecuteSQL("INSERT INTO CPMovementRow (IDCPMovement, IDCADocRow, IDCRCapitalAssets, IDCADocument) SELECT " & .Field("ID") & ", R.ID, R.IDCRCapitalAssets, R.IDCADocument FROM CADocRow R WHERE" & strPartnerFilter, SQLExecuteEnum.SQLExecuteDuplicateKeyIgnore)
+                    mSAFConnect.ExecuteSQL("INSERT INTO CPMovementRow (IDCPMovement, IDCADocRow, IDCRCapitalAssets, IDCADocument) SELECT " & .Field("ID") & ", R.ID, R.IDCRCapitalAssets, R.IDCADocument FROM CADocRow R WHERE" & strFilter, SQLExecuteEnum.SQLExecuteDuplicateKeyIgnore)
 NoCADocRows:
                     If Not SAFCallBack Is Nothing Then
                         If Not SAFCallBack.Notify(1001, enuSAFNotifies.SAFNotifyStatus, "", Nothing) Then GoTo Cancelled
@@ -337,7 +337,7 @@ ErrorHandler:
 ' notice and no error message. The only sign of it is Cancelled = True in pParams, and ReturnID is
 ' not set.
 Cancelled:
-        ParamsValue(pParams, "Cancelled") = CType(True, Object)
+        ParamsValue(pParams, "Cancelled") = True
 
     End Function
 
@@ -1339,16 +1339,14 @@ Cancelled:
 
     Private Function AddNew() As Boolean Implements ISAFObject.AddNew
 
-        Dim result As Boolean = mData.AddNew
-        Return result
+        Return mData.AddNew
 
     End Function
 
     Private Function Update() As Boolean Implements ISAFObject.Update
 
         CheckIDFields(mData)
-        Dim result As Boolean = mData.Update
-        Return result
+        Return mData.Update
 
     End Function
 
@@ -1436,7 +1434,7 @@ Cancelled:
         End Get
     End Property
 
-    Private Property objectitem(ByVal pIndex As String) As Object Implements ISAFObject.Field
+    Private Property Field(ByVal pIndex As String) As Object Implements ISAFObject.Field
         Get
             Return CType(mData.Field(pIndex), System.Object)
         End Get
@@ -1563,7 +1561,7 @@ Cancelled:
         End Set
     End Property
 
-    Private Property ObjectAttributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
+    Private Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
 
         Get
             Select Case index

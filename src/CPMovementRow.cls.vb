@@ -200,19 +200,15 @@ Imports Mellaria.SAF.ServFunctions
 
     'Changing persistence methods
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim b As Boolean
         'MERGE BEGIN
-        b = mData.AddNew()
+        ISAFObject_AddNew = mData.AddNew()
         'MERGE END
-        ISAFObject_AddNew = b
     End Function
 
     Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-        Dim b As Boolean
         'MERGE BEGIN
-        b = mData.Update()
+        ISAFObject_Update = mData.Update()
         'MERGE END
-        ISAFObject_Update = b
     End Function
 
     Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
@@ -308,10 +304,10 @@ Imports Mellaria.SAF.ServFunctions
     ''' For example, "CPMOVEMENT.NAME" has its dot at 11, so field "CPMOVEMENT" receives "NAME".
     ''' "A.B.C" passes "B.C" on to field "A".
     ''' </summary>
-    Private Property ISAFObject_Item(pIndex As String) As Object Implements ISAFObject.Field
+    Private Property ISAFObject_Field(pIndex As String) As Object Implements ISAFObject.Field
         Get
             'MERGE BEGIN
-            ISAFObject_Item = mData.Field(pIndex)
+            ISAFObject_Field = mData.Field(pIndex)
             'MERGE END
         End Get
         Set

@@ -459,20 +459,11 @@ Public Class CPReportRow
   End Function
 
   Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-    Dim success As Boolean
-
-    success = mData.AddNew()
-
-    ISAFObject_AddNew = success
-
+    ISAFObject_AddNew = mData.AddNew()
   End Function
 
   Private Function ISAFObject_Update() As Boolean Implements ISAFObject.Update
-    Dim success As Boolean
-
-    success = mData.Update()
-
-    ISAFObject_Update = success
+    ISAFObject_Update = mData.Update()
   End Function
 
   Private Function ISAFObject_CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate

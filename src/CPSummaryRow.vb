@@ -39,7 +39,6 @@ Public Class CPSummaryRow
                 ParamsValue(params, "ID", "1") = pID
             End If
         End If
-        Dim method As String = name
         ' The inner call always gets 0 as its ID. A pID reaches mData only through the "ID" entry
         ' added above.
         Return mData.Execute(name, params, 0)
@@ -522,7 +521,7 @@ Public Class CPSummaryRow
     ''' This type name matches the ProgId class part and the index name prefix used in the default
     ''' structure.
     ''' </summary>
-    Private ReadOnly Property SAFType1() As String Implements ISAFObject.SAFType
+    Private ReadOnly Property SAFType() As String Implements ISAFObject.SAFType
       Get
         Return "CPSummaryRow"
       End Get
@@ -533,13 +532,11 @@ Public Class CPSummaryRow
     End Function
 
     Private Function AddNew() As Boolean Implements ISAFObject.AddNew
-      Dim ret As Boolean = mData.AddNew
-      Return ret
+      Return mData.AddNew
     End Function
 
     Private Function Update() As Boolean Implements ISAFObject.Update
-      Dim ret As Boolean = mData.Update
-      Return ret
+      Return mData.Update
     End Function
 
     Private Function CancelUpdate() As Boolean Implements ISAFObject.CancelUpdate
@@ -570,7 +567,7 @@ Public Class CPSummaryRow
       Return mData.NextRec
     End Function
 
-    Private ReadOnly Property Count1() As Integer Implements ISAFObject.Count
+    Private ReadOnly Property Count() As Integer Implements ISAFObject.Count
       Get
         Return mData.Count
       End Get
@@ -592,7 +589,7 @@ Public Class CPSummaryRow
       Return mData.ChangeStructure(newFields)
     End Function
 
-    Private ReadOnly Property LinkProperty1() As ISAFProperty Implements ISAFObject.LinkProperty
+    Private ReadOnly Property LinkProperty() As ISAFProperty Implements ISAFObject.LinkProperty
       Get
         Return mData.LinkProperty
       End Get
@@ -602,7 +599,7 @@ Public Class CPSummaryRow
       Return mData.GetRows(rows, start, fields, includeBookmarks)
     End Function
 
-    Private ReadOnly Property Fields1() As ISAFFields Implements ISAFObject.Fields
+    Private ReadOnly Property Fields() As ISAFFields Implements ISAFObject.Fields
       Get
         Return mData.Fields
       End Get
@@ -634,7 +631,7 @@ Public Class CPSummaryRow
       End Set
     End Property
 
-    Private Property Order1() As String Implements ISAFObject.Order
+    Private Property Order() As String Implements ISAFObject.Order
       Get
         Return mData.Order
       End Get
@@ -643,7 +640,7 @@ Public Class CPSummaryRow
       End Set
     End Property
 
-    Private Property Filter1() As String Implements ISAFObject.Filter
+    Private Property Filter() As String Implements ISAFObject.Filter
       Get
         Return mData.Filter
       End Get
@@ -652,7 +649,7 @@ Public Class CPSummaryRow
       End Set
     End Property
 
-    Private Property Query1() As String Implements ISAFObject.Query
+    Private Property Query() As String Implements ISAFObject.Query
       Get
         Return mData.Query
       End Get
@@ -661,40 +658,40 @@ Public Class CPSummaryRow
       End Set
     End Property
 
-    Private ReadOnly Property BOF1() As Boolean Implements ISAFObject.BOF
+    Private ReadOnly Property BOF() As Boolean Implements ISAFObject.BOF
       Get
         Return mData.BOF
       End Get
     End Property
 
-    Private ReadOnly Property EOF1() As Boolean Implements ISAFObject.EOF
+    Private ReadOnly Property EOF() As Boolean Implements ISAFObject.EOF
       Get
         Return mData.EOF
       End Get
     End Property
 
-    Private ReadOnly Property IsValid1() As Boolean Implements ISAFObject.IsValid
+    Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
       Get
         ' On failure the inner error text is copied into mErrorDescription. That is the text the
         ' ErrorDescription attribute returns. A later successful check does not clear it.
-        Dim Summary As Boolean = mData.IsValid
-        If Not Summary Then
+        Dim valid As Boolean = mData.IsValid
+        If Not valid Then
           ' The description is read as an attribute of the inner object, not returned by IsValid
           ' itself.
           mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttrErrorDescription))
           Return False
         End If
-        ' This branch is reached only when Summary is True, so the property returns True here
+        ' This branch is reached only when valid is True, so the property returns True here
         ' whether or not mData is at EOF.
         If mData.EOF Then
           Return True
         Else
-          Return Summary
+          Return valid
         End If
       End Get
     End Property
 
-    Private Property Bookmark1() As Object Implements ISAFObject.Bookmark
+    Private Property Bookmark() As Object Implements ISAFObject.Bookmark
       Get
         Return mData.Bookmark
       End Get
@@ -707,7 +704,7 @@ Public Class CPSummaryRow
 	' SAFObjectAttrReadOnly [R]
 	' SAFObjectAttrHandlerEvent [HE]
 
-	Private Property Attributes1(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
+	Private Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
       Get
          Select Case index
          ' This index layout must match InitFields. ID is the clustered primary key, and
@@ -742,7 +739,7 @@ Public Class CPSummaryRow
       End Set
     End Property
 
-    Private Property Tag1() As Object Implements ISAFObject.Tag
+    Private Property Tag() As Object Implements ISAFObject.Tag
       Get
         Return mData.Tag
       End Get
@@ -751,7 +748,7 @@ Public Class CPSummaryRow
       End Set
     End Property
 
-    Private Property SAFConnect1() As ISAFConnect Implements ISAFObject.SAFConnect
+    Private Property SAFConnect() As ISAFConnect Implements ISAFObject.SAFConnect
       Get
         Return mSAFConnect
       End Get
@@ -772,7 +769,7 @@ Public Class CPSummaryRow
       End Set
     End Property
 
-    Private Property Parent1() As ISAFObject Implements ISAFObject.Parent
+    Private Property Parent() As ISAFObject Implements ISAFObject.Parent
       Get
         Return mParent
       End Get

@@ -215,9 +215,7 @@ Public Class CRCapitalAssetsCat
 
 
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim vResult As Boolean = mData.AddNew()
-
-        Return vResult
+        Return mData.AddNew()
     End Function
 
 
@@ -237,19 +235,18 @@ Public Class CRCapitalAssetsCat
         mData.let_Field("SYS_FLAGS", CInt(mData.Field("SYS_FLAGS")) _
          And (CInt(mData.Field("SYS_FLAGS")) Xor 256))
 
-        Dim resu As String = CheckUniqueFields(mData)
+        Dim wError As String = CheckUniqueFields(mData)
 
-        If (resu <> "") Then
+        If (wError <> "") Then
             ' The attributes are written after CancelUpdate, so the caller sees False with the
             ' uniqueness message from CheckUniqueFields, with sCANCELED set to False.
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.sCANCELED) = False
-            mData.Attributes(ISAFObjectAttributeEnum.sINVALID_REASON) = resu
-            mErrorDescription = resu
+            mData.Attributes(ISAFObjectAttributeEnum.sINVALID_REASON) = wError
+            mErrorDescription = wError
             Return False
         Else
-            Dim vResult As Boolean = mData.Update()
-            Return vResult
+            Return mData.Update()
         End If
     End Function
 

@@ -45,7 +45,7 @@ Public Class CPReport
         Dim TCA, CA, TCA_B, CA_B As Decimal
         Dim CurDate, BegDate, ToDate As Date
         Dim R_TCA, R_CA, TCA_Ref_B, CA_Ref_B As Decimal
-        Dim NewID As Date
+        Dim AccBookingDate As Date
         Dim BRAccountID, CRCAssetsCatID, DRStoreID, WorkerID As Integer
         Dim GRArticleID, GRCompanyID, GRDepartmentID, GRProjectID As Integer
         Dim PrevCRCAssets As Integer
@@ -71,7 +71,7 @@ Public Class CPReport
         Dim CADocRowRS As ISAFObject
         Dim Fld As ISAFField
         Dim Flds As ISAFFields
-        Dim RPacketRS As ISAFObject
+        Dim ReportRS As ISAFObject
         Dim tmpCPReport1 As String = ""
         Dim tmpCPReport2 As String = ""
         Dim tmpCPReport3 As String = ""
@@ -103,13 +103,13 @@ Public Class CPReport
             Exit Function
         End If
         'get report
-        RPacketRS = mSAFConnect.Parent.InitObject("CPReport", "", "ID=" & ParamsValue(pParams, "ID", "1"), "", SAFRecordSetType.saRecOpenDynamicReadOnly)
-        If RPacketRS.EOF Then
-            RPacketRS = Nothing
+        ReportRS = mSAFConnect.Parent.InitObject("CPReport", "", "ID=" & ParamsValue(pParams, "ID", "1"), "", SAFRecordSetType.saRecOpenDynamicReadOnly)
+        If ReportRS.EOF Then
+            ReportRS = Nothing
             Exit Function
         End If
 
-        With RPacketRS
+        With ReportRS
 
             ' A DocDate not after the cutoff counts as unset: no date filter is applied and the
             ' report runs up to today.
@@ -288,7 +288,7 @@ Public Class CPReport
         Next
 
         'Remove current report rows
-        mSAFConnect.ExecuteSQL("DELETE FROM CPReportRow WHERE IDCPReport=" & RPacketRS.Field("ID"), 0)
+        mSAFConnect.ExecuteSQL("DELETE FROM CPReportRow WHERE IDCPReport=" & ReportRS.Field("ID"), 0)
 
         ' The report's existing rows were deleted just above, so a cancel from here on leaves the
         ' report empty.
@@ -400,17 +400,17 @@ Public Class CPReport
 
         'Accounting years
         CADocRowRS = mSAFConnect.Parent.InitObject("SELECT AccYearBegin FROM BRAccountingYear ORDER BY AccYearBegin DESC", "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
-        ' Skips the newest accounting year. NewID becomes the third-newest year's begin plus one
-        ' day when there are at least three years, the second-newest's when there are two, and
-        ' otherwise keeps the default Date value. It serves as a lower bound for FromDate.
+        ' Skips the newest accounting year. AccBookingDate becomes the third-newest year's begin
+        ' plus one day when there are at least three years, the second-newest's when there are
+        ' two, and otherwise keeps the default Date value. It serves as a lower bound for FromDate.
         With CADocRowRS
             If Not .EOF Then
                 .NextRec()
                 If Not .EOF Then
-                    NewID = CDate(.Field("AccYearBegin")).AddDays(1)
+                    AccBookingDate = CDate(.Field("AccYearBegin")).AddDays(1)
                     .NextRec()
                     If Not .EOF Then
-                        NewID = CDate(.Field("AccYearBegin")).AddDays(1)
+                        AccBookingDate = CDate(.Field("AccYearBegin")).AddDays(1)
                     End If
                 End If
             End If
@@ -430,13 +430,13 @@ Public Class CPReport
                                     "WHERE R.DocDate <= " & SQLDate(LastDate, False, False) & vbCrLf &
                                     "ORDER BY R.IDCRCapitalAssets, R.DocDate, R.ID", "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
         Else
-            ' FromDate is the day after the last amortization entry. When that is older than NewID
-            ' it is raised to NewID, or to LastDate + 1 day when NewID is not before LastDate,
-            ' which leaves no rows to replay.
+            ' FromDate is the day after the last amortization entry. When that is older than
+            ' AccBookingDate it is raised to AccBookingDate, or to LastDate + 1 day when
+            ' AccBookingDate is not before LastDate, which leaves no rows to replay.
             FromDate = CDate(CADocRowRS.Field("DDate")).AddDays(1)
-            If FromDate < NewID Then
-                If NewID < LastDate Then
-                    FromDate = NewID
+            If FromDate < AccBookingDate Then
+                If AccBookingDate < LastDate Then
+                    FromDate = AccBookingDate
                 Else
                     FromDate = LastDate.AddDays(1)
                 End If
@@ -787,7 +787,7 @@ Public Class CPReport
                               vbTab & ", TotalAmount, TotalAmountBase, TotalAmountRef" & vbCrLf &
                               vbTab & ", AmountYear, AmountYearBase, AmountYearRef" & vbCrLf &
                               vbTab & ", AmountMonth, AmountMonthBase, AmountMonthRef)" & vbCrLf &
-                              "VALUES (" & RPacketRS.Field("ID") & ", " & CurCRCADocRow & "," & PrevCRCAssets & ", " & CNullStr(CRCAssetsCatID) & vbCrLf &
+                              "VALUES (" & ReportRS.Field("ID") & ", " & CurCRCADocRow & "," & PrevCRCAssets & ", " & CNullStr(CRCAssetsCatID) & vbCrLf &
                               vbTab & ", " & SQLDouble(MinAmortVal) & ", " & CNullStr(BRAccountID) & "," & CNullStr(GRCompanyID) & ", " & CNullStr(GRArticleID) & ", " & CNullStr(GRProjectID) & ", " & CNullStr(GRDepartmentID) & ", " & CNullStr(DRStoreID) & ", " & CNullStr(WorkerID) & vbCrLf &
                               vbTab & ", " & CStr(R_LValue) & ", " & SQLDouble(AmortVal) & ", " & SQLDouble(TCA_B) & ", " & SQLDouble(TCA_B) & ", " & SQLDouble(CA_B) & vbCrLf &
                               vbTab & ", " & SQLDouble(TCA_Ref_B) & ", " & SQLDouble(TCA_Ref_B) & "," & SQLDouble(CA_Ref_B) & vbCrLf &
@@ -819,7 +819,7 @@ Public Class CPReport
 
         'delete lines with 0 values
         mSAFConnect.ExecuteSQL("DELETE FROM CPReportRow" & vbCrLf &
-                               "WHERE Quantity=0 AND BasicCost=0 AND BasicCostBase=0 AND Amount=0 AND AmountBase=0 AND IDCPReport=" & RPacketRS.Field("ID"), SQLExecuteEnum.saExecNoLogs)
+                               "WHERE Quantity=0 AND BasicCost=0 AND BasicCostBase=0 AND Amount=0 AND AmountBase=0 AND IDCPReport=" & ReportRS.Field("ID"), SQLExecuteEnum.saExecNoLogs)
 
         If Callback IsNot Nothing Then
             If Not Callback.Notify(1001, NOTIFY_PROGRESS, "", Nothing) Then
@@ -833,14 +833,14 @@ Public Class CPReport
             mSAFConnect.ExecuteSQL("UPDATE T" & vbCrLf &
                            "SET ChargeTo=R.ChargeTo" & vbCrLf &
                            "from CPReportRow T INNER JOIN CADocRow R ON R.IDCRCapitalAssets=T.IDCRCapitalAssets AND R.DocName=N'CDReceipts'" & vbCrLf &
-                           "WHERE T.IDCPReport = " & RPacketRS.Field("ID"), SQLExecuteEnum.saExecNoLogs)
+                           "WHERE T.IDCPReport = " & ReportRS.Field("ID"), SQLExecuteEnum.saExecNoLogs)
         Else
             mSAFConnect.ExecuteSQL("UPDATE T" & vbCrLf &
                            "SET ChargeTo=R.ChargeTo" & vbCrLf &
                            "from CPReportRow T" & vbCrLf &
                            vbTab & "INNER JOIN (select IDCRCapitalAssets, ChargeTo" & vbCrLf &
                            vbTab & vbTab & vbTab & "from CADocRow where DocName=N'CDReceipts') R ON R.IDCRCapitalAssets=T.IDCRCapitalAssets" & vbCrLf &
-                           "WHERE T.IDCPReport = " & RPacketRS.Field("ID"), SQLExecuteEnum.saExecNoLogs)
+                           "WHERE T.IDCPReport = " & ReportRS.Field("ID"), SQLExecuteEnum.saExecNoLogs)
         End If
 
         If Callback IsNot Nothing Then
@@ -856,11 +856,11 @@ Public Class CPReport
         End If
 
         ' A failure here returns Nothing even though the rows have been written.
-        If Not SAFServFunctions.SwitchCurFields(mSAFConnect, "CPReportRow", pParams, "IDCPReport=" & RPacketRS.Field("ID")) Then
+        If Not SAFServFunctions.SwitchCurFields(mSAFConnect, "CPReportRow", pParams, "IDCPReport=" & ReportRS.Field("ID")) Then
             GoTo PErr
         End If
 
-        ParamsValue(pParams, "ReturnID") = RPacketRS.Field("ID")
+        ParamsValue(pParams, "ReturnID") = ReportRS.Field("ID")
         mSAFConnect.Attributes(ISAFConnectAttributeEnum.Clustered) = "CPReportRow"
 
         MakeReport = True
