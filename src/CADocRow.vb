@@ -287,8 +287,8 @@ Errors:
         With field
             .Name = "ID"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.AutoInc) = True
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .IndexType = IndexTypeEnum.IsPrimaryKey
         End With
         fields.Add(field)
@@ -297,7 +297,7 @@ Errors:
         With field
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.IT_UI
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
         End With
         fields.Add(field)
 
@@ -329,7 +329,7 @@ Errors:
         With field
             .Name = "ROWGUID"
             .FType = SAFDataType.IT_BIN_GUID
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -505,8 +505,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGBREGISTER5"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -514,8 +514,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGBREGISTER4"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -523,8 +523,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGBREGISTER3"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -532,8 +532,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGBREGISTER2"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -541,8 +541,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGBREGISTER1"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -550,8 +550,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGAREGISTER5"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -559,8 +559,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGAREGISTER4"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -568,8 +568,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGAREGISTER3"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -577,8 +577,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGAREGISTER2"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -586,8 +586,8 @@ Errors:
         With field
             .Name = "IDRECEIVERGAREGISTER1"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -595,8 +595,8 @@ Errors:
         With field
             .Name = "IDSENDERGBREGISTER5"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -604,8 +604,8 @@ Errors:
         With field
             .Name = "IDSENDERGBREGISTER4"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -613,8 +613,8 @@ Errors:
         With field
             .Name = "IDSENDERGBREGISTER3"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -622,8 +622,8 @@ Errors:
         With field
             .Name = "IDSENDERGBREGISTER2"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -631,8 +631,8 @@ Errors:
         With field
             .Name = "IDSENDERGBREGISTER1"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -640,8 +640,8 @@ Errors:
         With field
             .Name = "IDSENDERGAREGISTER5"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -649,8 +649,8 @@ Errors:
         With field
             .Name = "IDSENDERGAREGISTER4"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -658,8 +658,8 @@ Errors:
         With field
             .Name = "IDSENDERGAREGISTER3"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -667,8 +667,8 @@ Errors:
         With field
             .Name = "IDSENDERGAREGISTER2"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -676,8 +676,8 @@ Errors:
         With field
             .Name = "IDSENDERGAREGISTER1"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -685,8 +685,8 @@ Errors:
         With field
             .Name = "IDCADOCUMENT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -695,8 +695,8 @@ Errors:
         With field
             .Name = "IDSENDERARTICLE"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -705,8 +705,8 @@ Errors:
         With field
             .Name = "IDRECEIVERARTICLE"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -715,8 +715,8 @@ Errors:
         With field
             .Name = "IDGRUNIT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -724,8 +724,8 @@ Errors:
         With field
             .Name = "IDGRTAX"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -733,8 +733,8 @@ Errors:
         With field
             .Name = "IDSENDERDEPARTMENT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -743,8 +743,8 @@ Errors:
         With field
             .Name = "IDRECEIVERDEPARTMENT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -753,8 +753,8 @@ Errors:
         With field
             .Name = "IDSENDERPROJECT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -763,8 +763,8 @@ Errors:
         With field
             .Name = "IDRECEIVERPROJECT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -773,8 +773,8 @@ Errors:
         With field
             .Name = "IDBRACCOUNT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -783,8 +783,8 @@ Errors:
         With field
             .Name = "IDSENDERACCOUNT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -793,8 +793,8 @@ Errors:
         With field
             .Name = "IDGRCOMPANY"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -803,8 +803,8 @@ Errors:
         With field
             .Name = "IDSENDERWORKER"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -812,8 +812,8 @@ Errors:
         With field
             .Name = "IDRECEIVERWORKER"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -821,8 +821,8 @@ Errors:
         With field
             .Name = "IDSENDERCACAT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -831,8 +831,8 @@ Errors:
         With field
             .Name = "IDRECEIVERCACAT"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -841,8 +841,8 @@ Errors:
         With field
             .Name = "IDCRCAPITALASSETS"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.NoneUnique
         End With
         fields.Add(field)
@@ -851,8 +851,8 @@ Errors:
         With field
             .Name = "IDSENDERSTORE"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 
@@ -860,8 +860,8 @@ Errors:
         With field
             .Name = "IDRECEIVERSTORE"
             .FType = SAFDataType.IT_I4
-            .Attributes(ISAFFieldAttributeEnum.DenyNull) = True
-            .Attributes(ISAFFieldAttributeEnum.KeepNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         fields.Add(field)
 

@@ -154,9 +154,9 @@ Public Class CADocument
 		With vField
 			.Name = "ID" 'Do not translate
 			' ID, SYS_FLAGS, TS, the exchange rates, DOCGUID and the ID* key fields carry the
-			' SAFPrimaryKey attribute. None of them has SAFDBSaveChanges.
+			' SAFNotNull attribute. None of them has SAFDBSaveChanges.
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
 		vFields.Add(vField)
@@ -225,7 +225,7 @@ Public Class CADocument
 		With vField
 			.Name = "SYS_FLAGS" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Integer
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
 		vFields.Add(vField)
@@ -234,7 +234,7 @@ Public Class CADocument
 		With vField
 			.Name = "TS" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_DateTime
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
 		vFields.Add(vField)
@@ -309,7 +309,7 @@ Public Class CADocument
 		With vField
 			.Name = "REXCHANGERATEREF" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Double
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
 		vFields.Add(vField)
@@ -318,7 +318,7 @@ Public Class CADocument
 		With vField
 			.Name = "REXCHANGERATE" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Double
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
 		vFields.Add(vField)
@@ -465,7 +465,7 @@ Public Class CADocument
 		With vField
 			.Name = "DOCGUID" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Binary
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 			.IndexType = SAF.SAFTypeLibNET.IndexTypeEnum.SAFNonUnique
 		End With
@@ -553,7 +553,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDSDINVOICE" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.IndexType = SAF.SAFTypeLibNET.IndexTypeEnum.SAFNonUnique
 		End With
@@ -563,7 +563,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDPDINVOICE" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.IndexType = SAF.SAFTypeLibNET.IndexTypeEnum.SAFNonUnique
 		End With
@@ -573,7 +573,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRTERMPAYMENT" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 		End With
 		vFields.Add(vField)
@@ -582,7 +582,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRTERMDELIVERY" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 		End With
 		vFields.Add(vField)
@@ -591,7 +591,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRCOMPCONTPERSON" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 		End With
 		vFields.Add(vField)
@@ -600,7 +600,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRARTICLE" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.IndexType = SAF.SAFTypeLibNET.IndexTypeEnum.SAFNonUnique
 		End With
@@ -610,7 +610,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDREF" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			' IDREF is the key into GDOCUMENT.ID, and it is the same column the select query joins
 			' on. It also carries the primary index listed under SAFLinkList.
@@ -757,7 +757,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDPARTNERBACC" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -767,7 +767,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDOWNERBACC" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -777,7 +777,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRDOCSERIES" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -787,7 +787,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRDOCTYPE" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -797,7 +797,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGAREGISTER1" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -807,7 +807,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGAREGISTER2" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -817,7 +817,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGAREGISTER3" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -827,7 +827,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGAREGISTER4" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -837,7 +837,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGAREGISTER5" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -847,7 +847,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGBREGISTER1" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -857,7 +857,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGBREGISTER2" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -867,7 +867,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGBREGISTER3" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -877,7 +877,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGBREGISTER4" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -887,7 +887,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGBREGISTER5" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -897,7 +897,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDDRSTORE" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -907,7 +907,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRDEPARTMENT" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -917,7 +917,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRPROJECT" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -927,7 +927,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRTAX" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -937,7 +937,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRCURRENCY" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -947,7 +947,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDSAFUSER" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -957,7 +957,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDOWNER" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -967,7 +967,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDPARTNER" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 			.IndexType = SAF.SAFTypeLibNET.IndexTypeEnum.SAFNonUnique
@@ -978,7 +978,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGRCOMPANY" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 			.IndexType = SAF.SAFTypeLibNET.IndexTypeEnum.SAFNonUnique
@@ -989,7 +989,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDWORKER" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -999,7 +999,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDEREMPLOYEE" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -1009,7 +1009,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDGDCONTRACT" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -1019,7 +1019,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDSAFFILE" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -1029,7 +1029,7 @@ Public Class CADocument
 		With vField
 			.Name = "IDBRACCOUNT" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Long
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 			.IndexType = SAF.SAFTypeLibNET.IndexTypeEnum.SAFNonUnique
@@ -1041,7 +1041,7 @@ Public Class CADocument
 			.Name = "REFTYPE" 'Do not translate
 			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Text
 			.Size = 30
-			.Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			.IndexType = SAF.SAFTypeLibNET.IndexTypeEnum.SAFNonUnique
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True

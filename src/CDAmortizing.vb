@@ -895,7 +895,7 @@ Err1:
         With Field
             .Name = "ID"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
 
@@ -964,7 +964,7 @@ Err1:
         With Field
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.dtLong
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -973,7 +973,7 @@ Err1:
         With Field
             .Name = "TS"
             .FType = SAFDataType.dtDateTime
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1048,7 +1048,7 @@ Err1:
         With Field
             .Name = "REXCHANGERATEREF"
             .FType = SAFDataType.dtRate
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1057,7 +1057,7 @@ Err1:
         With Field
             .Name = "REXCHANGERATE"
             .FType = SAFDataType.dtRate
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1200,7 +1200,7 @@ Err1:
         With Field
             .Name = "DOCGUID"
             .FType = SAFDataType.dtID
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
             .IndexType = IndexTypeEnum.sqlNonUnique
         End With
@@ -1287,8 +1287,8 @@ Err1:
         With Field
             .Name = "IDSDINVOICE"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.sqlNonUnique
         End With
         Fields.Add(Field)
@@ -1297,8 +1297,8 @@ Err1:
         With Field
             .Name = "IDPDINVOICE"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.sqlNonUnique
         End With
         Fields.Add(Field)
@@ -1307,8 +1307,8 @@ Err1:
         With Field
             .Name = "IDGRTERMPAYMENT"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Fields.Add(Field)
 
@@ -1316,8 +1316,8 @@ Err1:
         With Field
             .Name = "IDGRTERMDELIVERY"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Fields.Add(Field)
 
@@ -1325,8 +1325,8 @@ Err1:
         With Field
             .Name = "IDGRCOMPCONTPERSON"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Fields.Add(Field)
 
@@ -1334,8 +1334,8 @@ Err1:
         With Field
             .Name = "IDGRARTICLE"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.sqlNonUnique
         End With
         Fields.Add(Field)
@@ -1346,8 +1346,8 @@ Err1:
         With Field
             .Name = "IDREF"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.sqlUnique
         End With
         Fields.Add(Field)
@@ -1485,8 +1485,8 @@ Err1:
         With Field
             .Name = "IDPARTNERBACC"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1495,8 +1495,8 @@ Err1:
         With Field
             .Name = "IDOWNERBACC"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1505,8 +1505,8 @@ Err1:
         With Field
             .Name = "IDGRDOCSERIES"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1515,8 +1515,8 @@ Err1:
         With Field
             .Name = "IDGRDOCTYPE"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1525,8 +1525,8 @@ Err1:
         With Field
             .Name = "IDGAREGISTER1"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1535,8 +1535,8 @@ Err1:
         With Field
             .Name = "IDGAREGISTER2"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1545,8 +1545,8 @@ Err1:
         With Field
             .Name = "IDGAREGISTER3"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1555,8 +1555,8 @@ Err1:
         With Field
             .Name = "IDGAREGISTER4"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1565,8 +1565,8 @@ Err1:
         With Field
             .Name = "IDGAREGISTER5"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1575,8 +1575,8 @@ Err1:
         With Field
             .Name = "IDGBREGISTER1"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1585,8 +1585,8 @@ Err1:
         With Field
             .Name = "IDGBREGISTER2"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1595,8 +1595,8 @@ Err1:
         With Field
             .Name = "IDGBREGISTER3"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1605,8 +1605,8 @@ Err1:
         With Field
             .Name = "IDGBREGISTER4"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1615,8 +1615,8 @@ Err1:
         With Field
             .Name = "IDGBREGISTER5"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1625,8 +1625,8 @@ Err1:
         With Field
             .Name = "IDDRSTORE"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1635,8 +1635,8 @@ Err1:
         With Field
             .Name = "IDGRDEPARTMENT"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1645,8 +1645,8 @@ Err1:
         With Field
             .Name = "IDGRPROJECT"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1655,8 +1655,8 @@ Err1:
         With Field
             .Name = "IDGRTAX"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1665,8 +1665,8 @@ Err1:
         With Field
             .Name = "IDGRCURRENCY"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1675,8 +1675,8 @@ Err1:
         With Field
             .Name = "IDSAFUSER"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1685,8 +1685,8 @@ Err1:
         With Field
             .Name = "IDOWNER"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1695,8 +1695,8 @@ Err1:
         With Field
             .Name = "IDPARTNER"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
             .IndexType = IndexTypeEnum.sqlNonUnique
         End With
@@ -1706,8 +1706,8 @@ Err1:
         With Field
             .Name = "IDGRCOMPANY"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
             .IndexType = IndexTypeEnum.sqlNonUnique
         End With
@@ -1717,8 +1717,8 @@ Err1:
         With Field
             .Name = "IDWORKER"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1727,8 +1727,8 @@ Err1:
         With Field
             .Name = "IDEREMPLOYEE"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1737,8 +1737,8 @@ Err1:
         With Field
             .Name = "IDGDCONTRACT"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1747,8 +1747,8 @@ Err1:
         With Field
             .Name = "IDSAFFILE"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
         Fields.Add(Field)
@@ -1757,8 +1757,8 @@ Err1:
         With Field
             .Name = "IDBRACCOUNT"
             .FType = SAFDataType.dtInteger
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
             .IndexType = IndexTypeEnum.sqlNonUnique
         End With
@@ -1769,8 +1769,8 @@ Err1:
             .Name = "REFTYPE"
             .FType = SAFDataType.dtString
             .Size = 30
-            .Attributes(ISAFFieldAttributeEnum.fieldSystemFlag) = True
-            .Attributes(ISAFFieldAttributeEnum.fieldWriteOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.sqlNonUnique
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With

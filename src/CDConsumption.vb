@@ -83,7 +83,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
         ' it holds, including an empty one.
         lIsCreated = mData.Attributes(ISAFObjectAttributeEnum.la_IsCreated)
         If lIsCreated Then
-            ' An empty partner name becomes a single space. PARTNERNAME is declared NotNull in
+            ' An empty partner name becomes a single space. PARTNERNAME is declared la_NotNull in
             ' InitFields.
             If CStr(mData.Field("PartnerName")) = "" Then
                 mData.let_Field("PartnerName", " ")
@@ -264,14 +264,14 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "ID"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
 
         lField = lFields.NewField
         With lField
-            ' Declared NotNull. Update replaces an empty value with a space when the record is
+            ' Declared la_NotNull. Update replaces an empty value with a space when the record is
             ' created.
             .Name = "PARTNERNAME"
             .FType = SAFDataType.la_text
@@ -332,7 +332,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.la_bytes
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -341,7 +341,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "TS"
             .FType = SAFDataType.la_date
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -416,7 +416,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "REXCHANGERATEREF"
             .FType = SAFDataType.la_float
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -425,7 +425,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "REXCHANGERATE"
             .FType = SAFDataType.la_float
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -570,7 +570,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
             ' Read-only. Update assigns a new GUID when it is empty.
             .Name = "DOCGUID"
             .FType = SAFDataType.la_guid
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
             .IndexType = IndexTypeEnum.la_indexNORMAL
         End With
@@ -659,8 +659,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
             ' also lists it as an index column.
             .Name = "IDSDINVOICE"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.la_indexNORMAL
         End With
         lFields.Add(lField)
@@ -669,8 +669,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDPDINVOICE"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.la_indexNORMAL
         End With
         lFields.Add(lField)
@@ -679,8 +679,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRTERMPAYMENT"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         lFields.Add(lField)
 
@@ -688,8 +688,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRTERMDELIVERY"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         lFields.Add(lField)
 
@@ -697,8 +697,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRCOMPCONTPERSON"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         lFields.Add(lField)
 
@@ -706,8 +706,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRARTICLE"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.la_indexNORMAL
         End With
         lFields.Add(lField)
@@ -718,8 +718,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
             ' links join through it, and la_RSQuery names it as Primary and Clustered.
             .Name = "IDREF"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = SAFTypeLibNET.IndexTypeEnum.la_indexUNIQUE
         End With
         lFields.Add(lField)
@@ -858,8 +858,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDPARTNERBACC"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -868,8 +868,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDOWNERBACC"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -878,8 +878,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRDOCSERIES"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -888,8 +888,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRDOCTYPE"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -898,8 +898,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGAREGISTER1"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -908,8 +908,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGAREGISTER2"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -918,8 +918,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGAREGISTER3"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -928,8 +928,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGAREGISTER4"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -938,8 +938,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGAREGISTER5"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -948,8 +948,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGBREGISTER1"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -958,8 +958,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGBREGISTER2"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -968,8 +968,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGBREGISTER3"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -978,8 +978,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGBREGISTER4"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -988,8 +988,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGBREGISTER5"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -998,8 +998,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDDRSTORE"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1008,8 +1008,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRDEPARTMENT"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1018,8 +1018,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRPROJECT"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1028,8 +1028,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRTAX"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1038,8 +1038,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRCURRENCY"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1048,8 +1048,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDSAFUSER"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1058,8 +1058,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDOWNER"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1068,8 +1068,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDPARTNER"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
             .IndexType = IndexTypeEnum.la_indexNORMAL
         End With
@@ -1079,8 +1079,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGRCOMPANY"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
             .IndexType = IndexTypeEnum.la_indexNORMAL
         End With
@@ -1090,8 +1090,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDWORKER"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1100,8 +1100,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDEREMPLOYEE"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1110,8 +1110,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDGDCONTRACT"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1120,8 +1120,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDSAFFILE"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
         lFields.Add(lField)
@@ -1130,8 +1130,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
         With lField
             .Name = "IDBRACCOUNT"
             .FType = SAFDataType.la_int
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
             .IndexType = IndexTypeEnum.la_indexNORMAL
         End With
@@ -1143,8 +1143,8 @@ Imports Mellaria.SAF.SAFTypeLibNET
             .Name = "REFTYPE"
             .FType = SAFDataType.la_text
             .Size = 30
-            .Attributes(ISAFFieldAttributeEnum.la_ReadOnly) = True
-            .Attributes(ISAFFieldAttributeEnum.la_CanBeNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = SAFTypeLibNET.IndexTypeEnum.la_indexNORMAL
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With

@@ -184,7 +184,7 @@ Public Class CDMovement
         With nFld
             .Name = "ID"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -250,7 +250,7 @@ Public Class CDMovement
         With nFld
             .Name = "SYS_FLAGS"
             .FType = SAFDT_I4
-            .Attributes(SAFFA_NOSAVETOXML) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -259,7 +259,7 @@ Public Class CDMovement
         With nFld
             .Name = "TS"
             .FType = SAFDT_DATE
-            .Attributes(SAFFA_NOSAVETOXML) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -334,7 +334,7 @@ Public Class CDMovement
         With nFld
             .Name = "REXCHANGERATEREF"
             .FType = SAFDT_DOUBLE
-            .Attributes(SAFFA_NOSAVETOXML) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -343,7 +343,7 @@ Public Class CDMovement
         With nFld
             .Name = "REXCHANGERATE"
             .FType = SAFDT_DOUBLE
-            .Attributes(SAFFA_NOSAVETOXML) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -487,7 +487,7 @@ Public Class CDMovement
         With nFld
             .Name = "DOCGUID"
             .FType = SAFDT_GUID
-            .Attributes(SAFFA_NOSAVETOXML) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(SAFFA_CANCOPY) = True
             .IndexType = SAFIDX_NORMAL
         End With
@@ -578,8 +578,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDSDINVOICE"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = SAFIDX_NORMAL
         End With
         mFlds.Add(nFld)
@@ -588,8 +588,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDPDINVOICE"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = SAFIDX_NORMAL
         End With
         mFlds.Add(nFld)
@@ -598,8 +598,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRTERMPAYMENT"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         mFlds.Add(nFld)
 
@@ -607,8 +607,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRTERMDELIVERY"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         mFlds.Add(nFld)
 
@@ -616,8 +616,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRCOMPCONTPERSON"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         mFlds.Add(nFld)
 
@@ -625,8 +625,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRARTICLE"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = SAFIDX_NORMAL
         End With
         mFlds.Add(nFld)
@@ -635,8 +635,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDREF"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             ' IDREF is the only field with SAFIDX_PRIMARY, and SAFOA_ADJUSTPARAMS names it as both
             ' primary and clustered key.
             .IndexType = SAFIDX_PRIMARY
@@ -761,8 +761,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDPARTNERBACC"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -771,8 +771,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDOWNERBACC"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -781,8 +781,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRDOCSERIES"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -791,8 +791,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRDOCTYPE"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -801,8 +801,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGAREGISTER1"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -811,8 +811,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGAREGISTER2"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -821,8 +821,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGAREGISTER3"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -831,8 +831,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGAREGISTER4"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -841,8 +841,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGAREGISTER5"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -851,8 +851,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGBREGISTER1"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -861,8 +861,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGBREGISTER2"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -871,8 +871,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGBREGISTER3"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -881,8 +881,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGBREGISTER4"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -891,8 +891,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGBREGISTER5"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -901,8 +901,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDDRSTORE"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -911,8 +911,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRDEPARTMENT"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -921,8 +921,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRPROJECT"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -931,8 +931,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRTAX"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -941,8 +941,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRCURRENCY"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -951,8 +951,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDSAFUSER"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -961,8 +961,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDOWNER"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -971,8 +971,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDPARTNER"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
             .IndexType = SAFIDX_NORMAL
         End With
@@ -982,8 +982,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGRCOMPANY"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
             .IndexType = SAFIDX_NORMAL
         End With
@@ -993,8 +993,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDWORKER"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -1003,8 +1003,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDEREMPLOYEE"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -1013,8 +1013,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDGDCONTRACT"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -1023,8 +1023,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDSAFFILE"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
         mFlds.Add(nFld)
@@ -1033,8 +1033,8 @@ Public Class CDMovement
         With nFld
             .Name = "IDBRACCOUNT"
             .FType = SAFDT_LONG
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(SAFFA_CANCOPY) = True
             .IndexType = SAFIDX_NORMAL
         End With
@@ -1047,8 +1047,8 @@ Public Class CDMovement
             .Name = "REFTYPE"
             .FType = SAFDT_STRING
             .Size = 30
-            .Attributes(SAFFA_NOSAVETOXML) = True
-            .Attributes(SAFFA_MANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = SAFIDX_NORMAL
             .Attributes(SAFFA_CANCOPY) = True
         End With

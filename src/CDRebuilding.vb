@@ -268,7 +268,7 @@ Public Class CDRebuilding
         With lField
             .Name = "ID"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -342,7 +342,7 @@ Public Class CDRebuilding
         With lField
             .Name = "SYS_FLAGS"
             .FType = SAFTypeLibNET.SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -352,7 +352,7 @@ Public Class CDRebuilding
         With lField
             .Name = "TS"
             .FType = SAFTypeLibNET.SAFDataType.SAFDate
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -435,7 +435,7 @@ Public Class CDRebuilding
         With lField
             .Name = "REXCHANGERATEREF"
             .FType = SAFTypeLibNET.SAFDataType.SAFDouble
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -445,7 +445,7 @@ Public Class CDRebuilding
         With lField
             .Name = "REXCHANGERATE"
             .FType = SAFTypeLibNET.SAFDataType.SAFDouble
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -611,7 +611,7 @@ Public Class CDRebuilding
             .Name = "DOCGUID"
             ' Filled by Update with a new GUID whenever it is empty, after DocUpdate succeeds.
             .FType = SAFTypeLibNET.SAFDataType.SAFGUID
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
             .IndexType = IndexTypeEnum.SAFSimpleIndex
         End With
@@ -709,8 +709,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDSDINVOICE"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFSimpleIndex
         End With
         lFields.Add(lField)
@@ -720,8 +720,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDPDINVOICE"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFSimpleIndex
         End With
         lFields.Add(lField)
@@ -731,8 +731,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRTERMPAYMENT"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         lFields.Add(lField)
 
@@ -741,8 +741,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRTERMDELIVERY"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         lFields.Add(lField)
 
@@ -751,8 +751,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRCOMPCONTPERSON"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         lFields.Add(lField)
 
@@ -761,8 +761,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRARTICLE"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFSimpleIndex
         End With
         lFields.Add(lField)
@@ -772,9 +772,9 @@ Public Class CDRebuilding
         With lField
             .Name = "IDREF"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
-            ' IDREF is the only field whose index allows nulls, and it carries no NotNull flag.
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
+            ' IDREF is the only field whose index allows nulls, and it carries no SAFFlagNotNull.
             ' SAFDetailsConstraint also makes it the clustered and primary index.
             .IndexType = IndexTypeEnum.SAFSimpleIndexWithNull
         End With
@@ -929,8 +929,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDPARTNERBACC"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -940,8 +940,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDOWNERBACC"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -951,8 +951,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRDOCSERIES"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -962,8 +962,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRDOCTYPE"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -974,8 +974,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGAREGISTER1"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -985,8 +985,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGAREGISTER2"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -996,8 +996,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGAREGISTER3"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1007,8 +1007,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGAREGISTER4"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1018,8 +1018,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGAREGISTER5"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1029,8 +1029,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGBREGISTER1"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1040,8 +1040,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGBREGISTER2"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1051,8 +1051,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGBREGISTER3"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1062,8 +1062,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGBREGISTER4"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1073,8 +1073,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGBREGISTER5"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1084,8 +1084,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDDRSTORE"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1095,8 +1095,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRDEPARTMENT"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1106,8 +1106,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRPROJECT"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1117,8 +1117,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRTAX"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1128,8 +1128,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRCURRENCY"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1139,8 +1139,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDSAFUSER"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1150,8 +1150,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDOWNER"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1161,8 +1161,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDPARTNER"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
             .IndexType = IndexTypeEnum.SAFSimpleIndex
         End With
@@ -1173,8 +1173,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGRCOMPANY"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
             .IndexType = IndexTypeEnum.SAFSimpleIndex
         End With
@@ -1185,8 +1185,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDWORKER"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1196,8 +1196,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDEREMPLOYEE"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1207,8 +1207,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDGDCONTRACT"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1218,8 +1218,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDSAFFILE"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
         lFields.Add(lField)
@@ -1229,8 +1229,8 @@ Public Class CDRebuilding
         With lField
             .Name = "IDBRACCOUNT"
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
             .IndexType = IndexTypeEnum.SAFSimpleIndex
         End With
@@ -1243,8 +1243,8 @@ Public Class CDRebuilding
             .FType = SAFTypeLibNET.SAFDataType.SAFWChar
             .Size = 30
             ' OnAddNew writes "CADocument" here for every new record.
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagFieldInPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFlagForeignKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFSimpleIndex
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With

@@ -288,7 +288,7 @@ Public Class CDReceipts
         With mField
             .Name = "ID"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -369,7 +369,7 @@ Public Class CDReceipts
         With mField
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.SAFFlags
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -380,7 +380,7 @@ Public Class CDReceipts
         With mField
             .Name = "TS"
             .FType = SAFDataType.SAFDate
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -471,7 +471,7 @@ Public Class CDReceipts
         With mField
             .Name = "REXCHANGERATEREF"
             .FType = SAFDataType.SAFNumeric
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -482,7 +482,7 @@ Public Class CDReceipts
         With mField
             .Name = "REXCHANGERATE"
             .FType = SAFDataType.SAFNumeric
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -657,7 +657,7 @@ Public Class CDReceipts
             .Name = "DOCGUID"
             ' Update fills this with a new GUID when it is empty, before the record is saved.
             .FType = SAFDataType.SAFGUID
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
             .IndexType = IndexTypeEnum.SAFUnique
         End With
@@ -764,8 +764,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDSDINVOICE"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFUnique
         End With
 
@@ -778,8 +778,8 @@ Public Class CDReceipts
             ' invoice. The PDINVOICE link below resolves through it.
             .Name = "IDPDINVOICE"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFUnique
         End With
 
@@ -790,8 +790,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRTERMPAYMENT"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
 
         mFields.Add(mField)
@@ -801,8 +801,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRTERMDELIVERY"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
 
         mFields.Add(mField)
@@ -812,8 +812,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRCOMPCONTPERSON"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
 
         mFields.Add(mField)
@@ -823,8 +823,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRARTICLE"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFUnique
         End With
 
@@ -835,8 +835,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDREF"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFPrimary
         End With
 
@@ -995,8 +995,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDPARTNERBACC"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1007,8 +1007,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDOWNERBACC"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1019,8 +1019,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRDOCSERIES"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1031,8 +1031,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRDOCTYPE"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1043,8 +1043,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGAREGISTER1"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1055,8 +1055,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGAREGISTER2"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1067,8 +1067,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGAREGISTER3"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1079,8 +1079,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGAREGISTER4"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1091,8 +1091,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGAREGISTER5"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1103,8 +1103,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGBREGISTER1"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1115,8 +1115,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGBREGISTER2"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1127,8 +1127,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGBREGISTER3"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1139,8 +1139,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGBREGISTER4"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1151,8 +1151,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGBREGISTER5"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1163,8 +1163,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDDRSTORE"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1175,8 +1175,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRDEPARTMENT"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1187,8 +1187,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRPROJECT"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1199,8 +1199,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRTAX"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1211,8 +1211,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRCURRENCY"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1223,8 +1223,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDSAFUSER"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1235,8 +1235,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDOWNER"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1247,8 +1247,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDPARTNER"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
             .IndexType = IndexTypeEnum.SAFUnique
         End With
@@ -1260,8 +1260,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGRCOMPANY"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
             .IndexType = IndexTypeEnum.SAFUnique
         End With
@@ -1273,8 +1273,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDWORKER"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
         mFields.Add(mField)
@@ -1284,8 +1284,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDEREMPLOYEE"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
         mFields.Add(mField)
@@ -1295,8 +1295,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDGDCONTRACT"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
         mFields.Add(mField)
@@ -1306,8 +1306,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDSAFFILE"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 
@@ -1318,8 +1318,8 @@ Public Class CDReceipts
         With mField
             .Name = "IDBRACCOUNT"
             .FType = SAFDataType.SAFInteger
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
             .IndexType = IndexTypeEnum.SAFUnique
         End With
@@ -1333,8 +1333,8 @@ Public Class CDReceipts
             .Name = "REFTYPE"
             .FType = SAFDataType.SAFString
             .Size = 30
-            .Attributes(ISAFFieldAttributeEnum.SAFPrimary) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFIndex) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFUnique
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With

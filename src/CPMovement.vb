@@ -438,8 +438,8 @@ Cancelled:
             With fld
                 .Name = "ID"
                 .FType = SAFDataType.SAFLong
-                .Attributes(ISAFFieldAttributeEnum.SafReadOnly) = True
-                .Attributes(ISAFFieldAttributeEnum.SafNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
                 .IndexType = IndexTypeEnum.UnivocalIndex
 
             End With
@@ -449,7 +449,7 @@ Cancelled:
             With fld
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.SAFInteger
-                .Attributes(ISAFFieldAttributeEnum.SafNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 
             End With
             .Add(fld)
@@ -1241,8 +1241,8 @@ Cancelled:
             With fld
                 .Name = "IDSAFUSER"
                 .FType = SAFDataType.SAFLong
-                .Attributes(ISAFFieldAttributeEnum.SafNotNull) = True
-                .Attributes(ISAFFieldAttributeEnum.SafHidden) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 
             End With
             .Add(fld)
@@ -1251,8 +1251,8 @@ Cancelled:
             With fld
                 .Name = "IDSAFShortCut"
                 .FType = SAFDataType.SAFLong
-                .Attributes(ISAFFieldAttributeEnum.SafNotNull) = True
-                .Attributes(ISAFFieldAttributeEnum.SafHidden) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
                 .IndexType = IndexTypeEnum.AllowDuplicates
 
             End With
@@ -1262,8 +1262,8 @@ Cancelled:
             With fld
                 .Name = "IDSAFForms"
                 .FType = SAFDataType.SAFLong
-                .Attributes(ISAFFieldAttributeEnum.SafNotNull) = True
-                .Attributes(ISAFFieldAttributeEnum.SafHidden) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
                 .IndexType = IndexTypeEnum.AllowDuplicates
 
             End With

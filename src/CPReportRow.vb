@@ -52,8 +52,8 @@ Public Class CPReportRow
         With f
             .Name = "ID"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldNOTNULL) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             ' ID is the primary key, and it must be non-null and mandatory.
             .IndexType = IndexTypeEnum.safIdxPRIMARYKEY
         End With
@@ -62,7 +62,7 @@ Public Class CPReportRow
         With f
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.saftLONG
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
         End With
         Call ff.Add(f)
         f = ff.newField
@@ -207,8 +207,8 @@ Public Class CPReportRow
             ' Each of the ID link columns from here to IDCADOCROW is mandatory and may not be
             ' empty. Each one feeds the reference field of the same name without the "ID" prefix.
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             ' This secondary key corresponds to the I_CPReportRow_IDCPREPORT index listed under
             ' safObjPARAMS_LIST.
             .IndexType = IndexTypeEnum.safIdxSECONDARYKEY
@@ -218,80 +218,80 @@ Public Class CPReportRow
         With f
             .Name = "IDEREMPLOYEE"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField
         With f
             .Name = "IDCRCAPITALASSETSCAT"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField
         With f
             .Name = "IDCRCAPITALASSETS"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField
         With f
             .Name = "IDDRSTORE"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField
         With f
             .Name = "IDGRCOMPANY"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField
         With f
             .Name = "IDGRDEPARTMENT"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField
         With f
             .Name = "IDGRPROJECT"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField
         With f
             .Name = "IDGRARTICLE"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField
         With f
             .Name = "IDBRACCOUNT"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField
         With f
             .Name = "IDCADOCROW"
             .FType = SAFDataType.saftINTEGER
-            .Attributes(ISAFFieldAttributeEnum.safFldMANDATORY) = True
-            .Attributes(ISAFFieldAttributeEnum.safFldNOEMPTY) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         Call ff.Add(f)
         f = ff.newField

@@ -66,8 +66,8 @@ Public Class CPSummaryRow
 		With newField
             .Name = "ID"
             .FType = SAFDataType.SAFNumericType
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldPK) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMustExist) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .IndexType = IndexTypeEnum.SAFClusteredIndexed
         End With
         newFields.Add(newField)
@@ -77,7 +77,7 @@ Public Class CPSummaryRow
             ' those may be left unset.
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.SAFBooleanType
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMustExist) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
         End With
         newFields.Add(newField)
         newField = newFields.newField
@@ -362,8 +362,8 @@ Public Class CPSummaryRow
         With newField
             .Name = "IDCPSUMMARY"
             .FType = SAFDataType.SAFNumericType
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMustExist) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldFK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .IndexType = IndexTypeEnum.SAFIndexed
         End With
         newFields.Add(newField)
@@ -372,48 +372,48 @@ Public Class CPSummaryRow
         With newField
             .Name = "IDCRCAPITALASSETSCAT"
             .FType = SAFDataType.SAFNumericType
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMustExist) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldFK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         newFields.Add(newField)
         newField = newFields.newField
         With newField
             .Name = "IDCRCAPITALASSETS"
             .FType = SAFDataType.SAFNumericType
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMustExist) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldFK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         newFields.Add(newField)
         newField = newFields.newField
         With newField
             .Name = "IDEREMPLOYEE"
             .FType = SAFDataType.SAFNumericType
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMustExist) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldFK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         newFields.Add(newField)
         newField = newFields.newField
         With newField
             .Name = "IDGRARTICLE"
             .FType = SAFDataType.SAFNumericType
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMustExist) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldFK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         newFields.Add(newField)
         newField = newFields.newField
         With newField
             .Name = "IDGRDEPARTMENT"
             .FType = SAFDataType.SAFNumericType
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMustExist) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldFK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         newFields.Add(newField)
         newField = newFields.newField
         With newField
             .Name = "IDGRPROJECT"
             .FType = SAFDataType.SAFNumericType
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldAttrMustExist) = True
-            .Attributes(ISAFFieldAttributeEnum.SAFFieldFK) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
         End With
         newFields.Add(newField)
         ' Each object field names its target object in LinkObject. LinkProperty.Value holds the

@@ -72,8 +72,8 @@ Implements ISAFObject
     With wField
       .Name = "ID"
       .FType = SAFDataType.TYPE_PK
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOMODIFY) = True
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
       .IndexType = IndexTypeEnum.INDEX_PRIMARY
     End With
     list.Add(wField)
@@ -82,7 +82,7 @@ Implements ISAFObject
     With wField
       .Name = "SYS_FLAGS"
       .FType = SAFDataType.TYPE_INT
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
     End With
     list.Add(wField)
 
@@ -99,7 +99,7 @@ Implements ISAFObject
     With wField
       .Name = "TS"
       .FType = SAFDataType.TYPE_TIMESTAMP
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
     End With
     list.Add(wField)
 
@@ -221,8 +221,8 @@ Implements ISAFObject
     With wField
       .Name = "IDCRCAPITALASSETSCAT"
       .FType = SAFDataType.TYPE_PK
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
-      .Attributes(ISAFFieldAttributeEnum.ATT_FOREIGNKEY) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
     End With
     list.Add(wField)
@@ -231,8 +231,8 @@ Implements ISAFObject
     With wField
       .Name = "IDREALEXPENSEACCOUNT"
       .FType = SAFDataType.TYPE_PK
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
-      .Attributes(ISAFFieldAttributeEnum.ATT_FOREIGNKEY) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
     End With
     list.Add(wField)
@@ -241,8 +241,8 @@ Implements ISAFObject
     With wField
       .Name = "IDASSETSACCOUNT"
       .FType = SAFDataType.TYPE_PK
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
-      .Attributes(ISAFFieldAttributeEnum.ATT_FOREIGNKEY) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
     End With
     list.Add(wField)
@@ -251,8 +251,8 @@ Implements ISAFObject
     With wField
       .Name = "IDAMORTACCOUNT"
       .FType = SAFDataType.TYPE_PK
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
-      .Attributes(ISAFFieldAttributeEnum.ATT_FOREIGNKEY) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
     End With
     list.Add(wField)
@@ -261,8 +261,8 @@ Implements ISAFObject
     With wField
       .Name = "IDEXPENSEACCOUNT"
       .FType = SAFDataType.TYPE_PK
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
-      .Attributes(ISAFFieldAttributeEnum.ATT_FOREIGNKEY) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
     End With
     list.Add(wField)
@@ -271,8 +271,8 @@ Implements ISAFObject
     With wField
       .Name = "IDGRUNIT"
       .FType = SAFDataType.TYPE_PK
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
-      .Attributes(ISAFFieldAttributeEnum.ATT_FOREIGNKEY) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
     End With
     list.Add(wField)
 
@@ -280,8 +280,8 @@ Implements ISAFObject
     With wField
       .Name = "IDSAFFILE"
       .FType = SAFDataType.TYPE_PK
-      .Attributes(ISAFFieldAttributeEnum.ATT_NOTNULL) = True
-      .Attributes(ISAFFieldAttributeEnum.ATT_FOREIGNKEY) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+      .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
     End With
     list.Add(wField)
 

@@ -100,8 +100,8 @@ Public Class CRCapitalAssetsCat
         With df
             .Name = "ID"
             .FType = SAFDataType.atInteger
-            .Attributes(ISAFFieldAttributeEnum.sPRIMARY_KEY) = True
-            .Attributes(ISAFFieldAttributeEnum.sNOT_NULL) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .IndexType = IndexTypeEnum.itPRIMARY
         End With
         dxf.Add(df)
@@ -110,7 +110,7 @@ Public Class CRCapitalAssetsCat
         With df
             .Name = "SYS_FLAGS"
             .FType = SAFDataType.atBigInt
-            .Attributes(ISAFFieldAttributeEnum.sNOT_NULL) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
         End With
         dxf.Add(df)
 
@@ -127,7 +127,7 @@ Public Class CRCapitalAssetsCat
         With df
             .Name = "TS"
             .FType = SAFDataType.atDateTime
-            .Attributes(ISAFFieldAttributeEnum.sNOT_NULL) = True
+            .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
         End With
         dxf.Add(df)
 

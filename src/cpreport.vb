@@ -968,8 +968,8 @@ noMakeReport:
             With F
                 .Name = "ID"
                 .FType = SAFDataType.saFld_INT
-                .Attributes(ISAFFieldAttributeEnum.Updateable) = True
-                .Attributes(ISAFFieldAttributeEnum.Retrievable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
                 .IndexType = IndexTypeEnum.saUniqueIndex
             End With
             .Add(F)
@@ -978,7 +978,7 @@ noMakeReport:
             With F
                 .Name = "SYS_FLAGS"
                 .FType = SAFDataType.saFld_BYTE
-                .Attributes(ISAFFieldAttributeEnum.Retrievable) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             End With
             .Add(F)
 
@@ -1637,8 +1637,8 @@ noMakeReport:
             With F
                 .Name = "IDSAFUSER"
                 .FType = SAFDataType.saFld_INT
-                .Attributes(ISAFFieldAttributeEnum.Retrievable) = True
-                .Attributes(ISAFFieldAttributeEnum.Hidden) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             End With
             .Add(F)
 
@@ -1646,8 +1646,8 @@ noMakeReport:
             With F
                 .Name = "IDSAFShortCut"
                 .FType = SAFDataType.saFld_INT
-                .Attributes(ISAFFieldAttributeEnum.Retrievable) = True
-                .Attributes(ISAFFieldAttributeEnum.Hidden) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
                 .IndexType = IndexTypeEnum.saNONUniqueIndex
             End With
             .Add(F)
@@ -1656,8 +1656,8 @@ noMakeReport:
             With F
                 .Name = "IDSAFForms"
                 .FType = SAFDataType.saFld_INT
-                .Attributes(ISAFFieldAttributeEnum.Retrievable) = True
-                .Attributes(ISAFFieldAttributeEnum.Hidden) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
                 .IndexType = IndexTypeEnum.saNONUniqueIndex
             End With
             .Add(F)

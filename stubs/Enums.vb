@@ -93,36 +93,9 @@ Namespace Mellaria.SAF.SAFTypeLibNET
     End Enum
 
     Public Enum ISAFFieldAttributeEnum
-        ATT_NOMODIFY = 2
-        AutoInc = 2
-        SAFFieldPK = 2
-        safFldNOTNULL = 2
-        SafReadOnly = 2
-        sPRIMARY_KEY = 2
-        Updateable = 2
-        ATT_NOTNULL = 3
-        DenyNull = 3
-        fieldSystemFlag = 3
-        la_ReadOnly = 3
-        Retrievable = 3
-        SAFFieldAttrMustExist = 3
-        SAFFlagFieldInPK = 3
-        safFldMANDATORY = 3
-        SafNotNull = 3
-        SAFPrimary = 3
-        SAFPrimaryKey = 3
-        sNOT_NULL = 3
-        ATT_FOREIGNKEY = 4
-        fieldWriteOnly = 4
-        Hidden = 4
-        KeepNull = 4
-        la_CanBeNull = 4
-        SAFFieldFK = 4
-        SAFFlagForeignKey = 4
-        safFldNOEMPTY = 4
+        SAFPrimaryKey = 2
+        SAFNotNull = 3
         SAFForeignKey = 4
-        SafHidden = 4
-        SAFIndex = 4
         ATT_SYSTEM = 5
         fieldNoSave = 5
         FilterSQL = 5
@@ -448,12 +421,10 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         Public Const SAFDT_TEXT As SAFDataType = 9
         Public Const SAFDT_GUID As SAFDataType = 72
         Public Const SAFDT_OBJECT As SAFDataType = 1000
-        Public Const SAFFA_NOSAVETOXML As ISAFFieldAttributeEnum = 3
         Public Const SAFFA_CANCOPY As ISAFFieldAttributeEnum = 7
         Public Const SAFFA_ALLOWZEROLENGTH As ISAFFieldAttributeEnum = 6
         Public Const SAFFA_NOSAVETOLIB As ISAFFieldAttributeEnum = 5
         Public Const SAFFA_RESULTFIELD As ISAFFieldAttributeEnum = 8
-        Public Const SAFFA_MANDATORY As ISAFFieldAttributeEnum = 4
         Public Const SAFFA_LINKCHILDFIELD As ISAFFieldAttributeEnum = 9
         Public Const SAFIDX_NORMAL As IndexTypeEnum = 1
         Public Const SAFIDX_PRIMARY As IndexTypeEnum = 2
