@@ -296,7 +296,7 @@ Errors:
         field = fields.newField()
         With field
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.IT_UI
+            .FType = SAFDataType.SAFFlags
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
         End With
         fields.Add(field)

@@ -224,7 +224,7 @@ Public Class CADocument
 		vField = vFields.newField
 		With vField
 			.Name = "SYS_FLAGS" 'Do not translate
-			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Integer
+			.FType = SAF.SAFTypeLibNET.SAFDataType.SAFFlags
 			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With
@@ -346,7 +346,7 @@ Public Class CADocument
 		vField = vFields.newField
 		With vField
 			.Name = "PENALTYPERCENT" 'Do not translate
-			.FType = SAF.SAFTypeLibNET.SAFDataType.db_Percent
+			.FType = SAF.SAFTypeLibNET.SAFDataType.SAFPercent
 			.Attributes(ISAFFieldAttributeEnum.SAFDBSaveChanges) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFFormulaField) = True
 		End With

@@ -963,7 +963,7 @@ Err1:
         Field = Fields.newField
         With Field
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.dtLong
+            .FType = SAFDataType.SAFFlags
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With
@@ -1085,7 +1085,7 @@ Err1:
         Field = Fields.newField
         With Field
             .Name = "PENALTYPERCENT"
-            .FType = SAFDataType.dtPercent
+            .FType = SAFDataType.SAFPercent
             .Attributes(ISAFFieldAttributeEnum.fieldNoSave) = True
             .Attributes(ISAFFieldAttributeEnum.fieldNoTransfer) = True
         End With

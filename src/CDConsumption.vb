@@ -331,7 +331,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
         lField = lFields.NewField
         With lField
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.la_bytes
+            .FType = SAFDataType.SAFFlags
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With
@@ -453,7 +453,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
         lField = lFields.NewField
         With lField
             .Name = "PENALTYPERCENT"
-            .FType = SAFDataType.la_percent
+            .FType = SAFDataType.SAFPercent
             .Attributes(ISAFFieldAttributeEnum.la_UFormat) = True
             .Attributes(ISAFFieldAttributeEnum.la_Hidden) = True
         End With

@@ -249,7 +249,7 @@ Public Class CDMovement
         nFld = mFlds.newField
         With nFld
             .Name = "SYS_FLAGS"
-            .FType = SAFDT_I4
+            .FType = SAFDataType.SAFFlags
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With
@@ -371,7 +371,7 @@ Public Class CDMovement
         nFld = mFlds.newField
         With nFld
             .Name = "PENALTYPERCENT"
-            .FType = SAFDT_FLOAT
+            .FType = SAFDataType.SAFPercent
             .Attributes(SAFFA_NOSAVETOLIB) = True
             .Attributes(SAFFA_CANCOPY) = True
         End With

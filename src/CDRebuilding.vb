@@ -341,7 +341,7 @@ Public Class CDRebuilding
         lField = lFields.newField
         With lField
             .Name = "SYS_FLAGS"
-            .FType = SAFTypeLibNET.SAFDataType.SAFInteger
+            .FType = SAFTypeLibNET.SAFDataType.SAFFlags
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With
@@ -480,7 +480,7 @@ Public Class CDRebuilding
         lField = lFields.newField
         With lField
             .Name = "PENALTYPERCENT"
-            .FType = SAFTypeLibNET.SAFDataType.SAFCurrency
+            .FType = SAFTypeLibNET.SAFDataType.SAFPercent
             .Attributes(ISAFFieldAttributeEnum.SAFFlagIsUpdateable) = True
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
         End With

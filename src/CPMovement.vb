@@ -448,7 +448,7 @@ Cancelled:
             fld = .newField
             With fld
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.SAFInteger
+                .FType = SAFDataType.SAFFlags
                 .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 
             End With

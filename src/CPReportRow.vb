@@ -61,7 +61,7 @@ Public Class CPReportRow
         f = ff.newField
         With f
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.saftLONG
+            .FType = SAFDataType.SAFFlags
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
         End With
         Call ff.Add(f)

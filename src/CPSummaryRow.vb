@@ -76,7 +76,7 @@ Public Class CPSummaryRow
             ' SYS_FLAGS and every ID field are MustExist. None of the float value fields are, so
             ' those may be left unset.
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.SAFBooleanType
+            .FType = SAFDataType.SAFFlags
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
         End With
         newFields.Add(newField)

@@ -71,7 +71,7 @@ Implements ISAFObject
     wField = list.newField
     With wField
       .Name = "ID"
-      .FType = SAFDataType.TYPE_PK
+      .FType = SAFDataType.SAFInteger
       .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
       .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
       .IndexType = IndexTypeEnum.INDEX_PRIMARY
@@ -81,7 +81,7 @@ Implements ISAFObject
     wField = list.newField
     With wField
       .Name = "SYS_FLAGS"
-      .FType = SAFDataType.TYPE_INT
+      .FType = SAFDataType.SAFFlags
       .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
     End With
     list.Add(wField)
@@ -220,7 +220,7 @@ Implements ISAFObject
     wField = list.newField
     With wField
       .Name = "IDCRCAPITALASSETSCAT"
-      .FType = SAFDataType.TYPE_PK
+      .FType = SAFDataType.SAFInteger
       .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
       .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
@@ -230,7 +230,7 @@ Implements ISAFObject
     wField = list.newField
     With wField
       .Name = "IDREALEXPENSEACCOUNT"
-      .FType = SAFDataType.TYPE_PK
+      .FType = SAFDataType.SAFInteger
       .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
       .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
@@ -240,7 +240,7 @@ Implements ISAFObject
     wField = list.newField
     With wField
       .Name = "IDASSETSACCOUNT"
-      .FType = SAFDataType.TYPE_PK
+      .FType = SAFDataType.SAFInteger
       .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
       .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
@@ -250,7 +250,7 @@ Implements ISAFObject
     wField = list.newField
     With wField
       .Name = "IDAMORTACCOUNT"
-      .FType = SAFDataType.TYPE_PK
+      .FType = SAFDataType.SAFInteger
       .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
       .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
@@ -260,7 +260,7 @@ Implements ISAFObject
     wField = list.newField
     With wField
       .Name = "IDEXPENSEACCOUNT"
-      .FType = SAFDataType.TYPE_PK
+      .FType = SAFDataType.SAFInteger
       .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
       .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
       .IndexType = IndexTypeEnum.INDEX_INDEXED
@@ -270,7 +270,7 @@ Implements ISAFObject
     wField = list.newField
     With wField
       .Name = "IDGRUNIT"
-      .FType = SAFDataType.TYPE_PK
+      .FType = SAFDataType.SAFInteger
       .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
       .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
     End With
@@ -279,7 +279,7 @@ Implements ISAFObject
     wField = list.newField
     With wField
       .Name = "IDSAFFILE"
-      .FType = SAFDataType.TYPE_PK
+      .FType = SAFDataType.SAFInteger
       .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
       .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
     End With

@@ -109,7 +109,7 @@ Public Class CRCapitalAssetsCat
         df = dxf.newField
         With df
             .Name = "SYS_FLAGS"
-            .FType = SAFDataType.atBigInt
+            .FType = SAFDataType.SAFFlags
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
         End With
         dxf.Add(df)

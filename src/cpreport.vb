@@ -977,7 +977,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "SYS_FLAGS"
-                .FType = SAFDataType.saFld_BYTE
+                .FType = SAFDataType.SAFFlags
                 .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             End With
             .Add(F)
@@ -985,7 +985,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "WORKERIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -993,7 +993,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "WORKERCTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1004,7 +1004,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "WORKERCODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1012,7 +1012,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "WORKERCATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1020,7 +1020,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "STORECODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1028,7 +1028,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "PROJECTCODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1036,7 +1036,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "PARTNERIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1044,7 +1044,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "PARTNERCTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1054,7 +1054,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "PARTNERCODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1062,7 +1062,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "PARTNERCATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1071,7 +1071,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRPROJECTIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1079,7 +1079,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRPROJECTCTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1089,7 +1089,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRPROJECTCATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1097,7 +1097,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRDEPARTMENTIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1105,7 +1105,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRDEPARTMENTCTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1115,7 +1115,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRDEPARTMENTCATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1123,7 +1123,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRCOMPANYIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1131,7 +1131,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRCOMPANYCTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1141,7 +1141,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRCOMPANYCATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1149,7 +1149,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRARTICLEIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1157,7 +1157,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRARTICLECTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1167,7 +1167,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GRARTICLECATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1175,7 +1175,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER5IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1183,7 +1183,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER5CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1193,7 +1193,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER5CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1201,7 +1201,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER4IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1209,7 +1209,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER4CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1219,7 +1219,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER4CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1227,7 +1227,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER3IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1235,7 +1235,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER3CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1245,7 +1245,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER3CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1253,7 +1253,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER2IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1261,7 +1261,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER2CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1271,7 +1271,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER2CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1279,7 +1279,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER1IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1287,7 +1287,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER1CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1297,7 +1297,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GBREGISTER1CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1305,7 +1305,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER5IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1313,7 +1313,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER5CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1323,7 +1323,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER5CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1332,7 +1332,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER4IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1340,7 +1340,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER4CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1350,7 +1350,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER4CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1358,7 +1358,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER3IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1366,7 +1366,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER3CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1376,7 +1376,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER3CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1384,7 +1384,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER2IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1392,7 +1392,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER2CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1402,7 +1402,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER2CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1410,7 +1410,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER1IDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1418,7 +1418,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER1CTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1428,7 +1428,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "GAREGISTER1CATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1436,7 +1436,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "EREMPLOYEEIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1444,7 +1444,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "EREMPLOYEECTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1454,7 +1454,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "EREMPLOYEECATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1462,7 +1462,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "EMPLOYEECODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1470,7 +1470,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "DRSTOREIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1478,7 +1478,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "DRSTORECTGR"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 127
                 .Attributes(ISAFFieldAttributeEnum.CodeData) = True
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
@@ -1488,7 +1488,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "DRSTORECATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1504,7 +1504,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "DEPARTMENTCODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1513,7 +1513,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "CRCASSETSIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1522,7 +1522,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "CRCASSETSCODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1530,7 +1530,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "CRCASSETSCATIDS"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1540,7 +1540,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "COMPANYCODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1548,7 +1548,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "BREGISTER5CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1556,7 +1556,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "BREGISTER4CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1564,7 +1564,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "BREGISTER3CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1572,7 +1572,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "BREGISTER2CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1580,7 +1580,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "BREGISTER1CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1588,7 +1588,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "ARTICLECODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1596,7 +1596,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "AREGISTER5CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1604,7 +1604,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "AREGISTER4CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1612,7 +1612,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "AREGISTER3CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1620,7 +1620,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "AREGISTER2CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1628,7 +1628,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "AREGISTER1CODES"
-                .FType = SAFDataType.saFld_NUMBERS
+                .FType = SAFDataType.SAFMemo
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With
             .Add(F)
@@ -1665,7 +1665,7 @@ noMakeReport:
             F = .newField
             With F
                 .Name = "CurrencyMode"
-                .FType = SAFDataType.saFld_CODE
+                .FType = SAFDataType.SAFText
                 .Size = 10
                 .Attributes(ISAFFieldAttributeEnum.FilterSQL) = True
             End With

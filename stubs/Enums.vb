@@ -3,16 +3,7 @@
 Namespace Mellaria.SAF.SAFTypeLibNET
 
     Public Enum SAFDataType
-        atBigInt = 3
-        db_Integer = 3
-        dtLong = 3
-        IT_UI = 3
-        la_bytes = 3
-        SAFBooleanType = 3
         SAFFlags = 3
-        saFld_BYTE = 3
-        saftLONG = 3
-        TYPE_INT = 3
         atInteger = 4
         db_Long = 4
         dtInteger = 4
@@ -23,7 +14,6 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         SAFLong = 4
         SAFNumericType = 4
         saftINTEGER = 4
-        TYPE_PK = 4
         db_Double = 5
         dtRate = 5
         la_float = 5
@@ -52,7 +42,6 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         dtString = 8
         IT_STR = 8
         la_text = 8
-        saFld_CODE = 8
         SAFString = 8
         SAFText = 8
         SAFWChar = 8
@@ -61,7 +50,6 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         dtLongText = 9
         IT_STR_MEMO = 9
         la_memo = 9
-        saFld_NUMBERS = 9
         SAFMemo = 9
         TYPE_MEMO = 9
         db_Boolean = 11
@@ -69,9 +57,6 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         la_boolean = 11
         SAFBool = 11
         SAFBoolean = 11
-        db_Percent = 13
-        dtPercent = 13
-        la_percent = 13
         SAFPercent = 13
         IT_NUMERIC = 14
         saftFLOAT = 14
@@ -413,10 +398,8 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         Public Const SAFDT_LONG As SAFDataType = 4
         Public Const SAFDT_STRING As SAFDataType = 8
         Public Const SAFDT_DATE As SAFDataType = 7
-        Public Const SAFDT_I4 As SAFDataType = 3
         Public Const SAFDT_CURRENCY As SAFDataType = 6
         Public Const SAFDT_DOUBLE As SAFDataType = 5
-        Public Const SAFDT_FLOAT As SAFDataType = 13
         Public Const SAFDT_LOGICAL As SAFDataType = 11
         Public Const SAFDT_TEXT As SAFDataType = 9
         Public Const SAFDT_GUID As SAFDataType = 72
