@@ -1348,7 +1348,7 @@ Err1:
             .FType = SAFDataType.dtInteger
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
-            .IndexType = IndexTypeEnum.sqlUnique
+            .IndexType = IndexTypeEnum.SAFPrimary
         End With
         Fields.Add(Field)
 

@@ -720,7 +720,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
             .FType = SAFDataType.la_int
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
-            .IndexType = SAFTypeLibNET.IndexTypeEnum.la_indexUNIQUE
+            .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFPrimary
         End With
         lFields.Add(lField)
 

@@ -774,9 +774,9 @@ Public Class CDRebuilding
             .FType = SAFTypeLibNET.SAFDataType.SAFLong
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
-            ' IDREF is the only field whose index allows nulls, and it carries no SAFFlagNotNull.
-            ' SAFDetailsConstraint also makes it the clustered and primary index.
-            .IndexType = IndexTypeEnum.SAFSimpleIndexWithNull
+            ' IDREF is the only field with the primary index, and it carries no SAFFlagNotNull.
+            ' The index definitions (SafObjectClusteredDef) also make it the clustered index.
+            .IndexType = IndexTypeEnum.SAFPrimary
         End With
         lFields.Add(lField)
 

@@ -461,7 +461,7 @@ Public Class CDReceipts
             .Attributes(ISAFFieldAttributeEnum.SAFNullable) = True
             .Attributes(ISAFFieldAttributeEnum.SAFApplicationDefined) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -496,7 +496,7 @@ Public Class CDReceipts
             .Size = 20
             .Attributes(ISAFFieldAttributeEnum.SAFApplicationDefined) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -646,7 +646,7 @@ Public Class CDReceipts
             .Size = 20
             .Attributes(ISAFFieldAttributeEnum.SAFApplicationDefined) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -659,7 +659,7 @@ Public Class CDReceipts
             .FType = SAFDataType.SAFGUID
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -671,7 +671,7 @@ Public Class CDReceipts
             .FType = SAFDataType.SAFDate
             .Attributes(ISAFFieldAttributeEnum.SAFApplicationDefined) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -706,7 +706,7 @@ Public Class CDReceipts
             .FType = SAFDataType.SAFDate
             .Attributes(ISAFFieldAttributeEnum.SAFApplicationDefined) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -766,7 +766,7 @@ Public Class CDReceipts
             .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -780,7 +780,7 @@ Public Class CDReceipts
             .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -825,7 +825,7 @@ Public Class CDReceipts
             .FType = SAFDataType.SAFInteger
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -1250,7 +1250,7 @@ Public Class CDReceipts
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -1263,7 +1263,7 @@ Public Class CDReceipts
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -1321,7 +1321,7 @@ Public Class CDReceipts
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
         End With
 
         mFields.Add(mField)
@@ -1335,7 +1335,7 @@ Public Class CDReceipts
             .Size = 30
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
-            .IndexType = IndexTypeEnum.SAFUnique
+            .IndexType = IndexTypeEnum.SAFNonUnique
             .Attributes(ISAFFieldAttributeEnum.SAFNotEmpty) = True
         End With
 

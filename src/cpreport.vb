@@ -970,7 +970,7 @@ noMakeReport:
                 .FType = SAFDataType.saFld_INT
                 .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
-                .IndexType = IndexTypeEnum.saUniqueIndex
+                .IndexType = IndexTypeEnum.SAFPrimary
             End With
             .Add(F)
 
