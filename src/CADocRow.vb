@@ -23,7 +23,7 @@ Public Class CADocRow
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' Filled only by IsValid and returned for the ErrDescription attribute.
+    ''' Filled only by IsValid and returned for the SAFErrorDescription attribute.
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -1516,8 +1516,8 @@ Errors:
                 ' "Link.Field" writes into the linked object. It splits at the first dot only, so
                 ' "A.B.C" sets field "B.C" on A.
                 If InStr(1, pIndex, ".") > 0 Then
-                    ' Assign is switched on for the inner object and never switched off here.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.Assign, True)
+                    ' SAFObjectSplitFields is switched on for the inner object and never switched off here.
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
                     Dim dotP As Integer = InStr(1, pIndex, ".")
                     Dim I_O As ISAFObject = mData.Field(Left(pIndex, dotP - 1))
                     I_O.Field(Mid(pIndex, dotP + 1)) = value
@@ -1570,11 +1570,11 @@ Errors:
 
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
-            ' When the inner object is invalid, its error text is kept for the ErrDescription
+            ' When the inner object is invalid, its error text is kept for the SAFErrorDescription
             ' attribute before returning False.
             Dim IsValid As Boolean = mData.IsValid
             If Not IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ErrDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 ISAFObject_IsValid = False
                 Return False
             Else
@@ -1603,7 +1603,7 @@ Errors:
                 ' Index list for the table: clustered on IDCRCapitalAssets, primary key on ID. It
                 ' needs one entry for each field marked NoneUnique in InitFields, so add or remove
                 ' both together.
-                Case ISAFObjectAttributeEnum.ClusterFields
+                Case ISAFObjectAttributeEnum.SafObjectClusteredDef
                     Dim params As ISAFParams
                     params = mSAFConnect.Parent.newISAFParams()
                     SAFServFunctions.ParamsValue(params, "Clustered") = "IDCRCapitalAssets"
@@ -1626,7 +1626,7 @@ Errors:
                     SAFServFunctions.ParamsValue(params, "I_CADocRow_IDCRCAPITALASSETS", "Field_1") = "IDCRCAPITALASSETS"
                     Return params
 
-                Case ISAFObjectAttributeEnum.ObjectDependencies
+                Case ISAFObjectAttributeEnum.SAFDependencies
                     ' Two rows of three entries each: dependent object, its column pointing at
                     ' this row, and a flag.
                     Dim DependsOn(1, 2) As Object
@@ -1639,7 +1639,7 @@ Errors:
                     Return DependsOn
 
                 ' Returns this wrapper's own text, set only by IsValid, not the inner object's.
-                Case ISAFObjectAttributeEnum.ErrDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.MultiEditable
                     Return False

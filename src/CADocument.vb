@@ -613,7 +613,7 @@ Public Class CADocument
 			.Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
 			.Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
 			' IDREF is the key into GDOCUMENT.ID, and it is the same column the select query joins
-			' on. It also carries the primary index listed under SAFLinkList.
+			' on. It also carries the primary index listed under SafObjectClusteredDef.
 			.IndexType = SAF.SAFTypeLibNET.IndexTypeEnum.SAFPrimary
 		End With
 		vFields.Add(vField)
@@ -1836,7 +1836,7 @@ Public Class CADocument
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then 'Do not translate
                     ' The attribute is switched on before the link field is read, and nothing here
                     ' switches it off again.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFGetMemberField, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
                     vPos = InStr(1, pIndex, ".", CompareMethod.Binary) 'Do not translate
                     vObject = mData.Field(Left(pIndex, vPos - 1))
                     vObject.Field(Mid(pIndex, vPos + 1)) = Value
@@ -1888,16 +1888,16 @@ Public Class CADocument
 
 	''' <summary>
 	''' mErrorDescription is refreshed only when the base check fails. After a later successful
-	''' check, the SAFErrDescription attribute still returns the older text.
+	''' check, the SAFErrorDescription attribute still returns the older text.
 	''' </summary>
 	Private ReadOnly Property IsValid() As Boolean Implements SAFTypeLibNET.ISAFObject.IsValid
 		Get
 			Dim vAux As Boolean
 			vAux = mData.IsValid
 			If Not vAux Then
-				' This copy is what Attributes(SAFErrDescription) returns. The getter answers from
+				' This copy is what Attributes(SAFErrorDescription) returns. The getter answers from
 				' mErrorDescription rather than asking mData.
-				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrDescription))
+				mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
 				Return False
 			Else
 				If mData.EOF Then
@@ -1926,7 +1926,7 @@ Public Class CADocument
 				' The index definitions returned here are three non-unique indexes, named
 				' I_CADocument_<field>, on the two invoice keys and the article key. The clustered
 				' and primary index is on IDREF.
-				Case ISAFObjectAttributeEnum.SAFLinkList
+				Case ISAFObjectAttributeEnum.SafObjectClusteredDef
 					vParams = mSAFConnect.Parent.newISAFParams
                     SAFServFunctions.ParamsValue(vParams, "I_CADocument_IDSDINVOICE", "Field_1") = "IDSDINVOICE" 'Do not translate
                     SAFServFunctions.ParamsValue(vParams, "I_CADocument_IDPDINVOICE", "Field_1") = "IDPDINVOICE" 'Do not translate
@@ -1934,7 +1934,7 @@ Public Class CADocument
                     SAFServFunctions.ParamsValue(vParams, "Clustered") = "IDREF"
                     SAFServFunctions.ParamsValue(vParams, "Primary") = "IDREF"
                     Attributes = vParams
-				Case ISAFObjectAttributeEnum.SAFRefFieldList
+				Case ISAFObjectAttributeEnum.SAFDependencies
 					' The bounds are inclusive, so this array has 38 rows (0 to 37) and 3 columns.
 					' Each row holds a table name, the column in that table that refers to this
 					' document, and a Boolean. Adding a row means raising the first bound.
@@ -1979,7 +1979,7 @@ Public Class CADocument
 					x(36, 0) = "BPGLedgerRow" : x(36, 1) = "IDGDOCUMENT" : x(36, 2) = False
                     x(37, 0) = "VPIKMDInf" : x(37, 1) = "IDGDOCUMENT" : x(37, 2) = False
                     Return x
-				Case ISAFObjectAttributeEnum.SAFErrDescription
+				Case ISAFObjectAttributeEnum.SAFErrorDescription
 					Return mErrorDescription
 				' These four attributes are answered here and never reach the base implementation.
 				' Every other index falls through to mData.

@@ -65,7 +65,7 @@ Public Class CDAmortizing
         With mData
             ' PARTNERNAME is declared fieldNotEmpty, so a new record without a partner name gets a
             ' single space instead of an empty string.
-            If .Attributes(ISAFObjectAttributeEnum.censorCreateFlag) Then
+            If .Attributes(ISAFObjectAttributeEnum.SAFIsNew) Then
                 If CStr(.Field("PartnerName")) = "" Then
                     .let_Field("PartnerName", " ")
                 End If
@@ -1340,7 +1340,7 @@ Err1:
         End With
         Fields.Add(Field)
 
-        ' Unique index. It is also the clustered and primary key named in the censorSupressQuery
+        ' Unique index. It is also the clustered and primary key named in the SafObjectClusteredDef
         ' attribute.
         Field = Fields.newField
         With Field
@@ -2423,7 +2423,7 @@ Err1:
 
         ' The filter limits the shared CADocument table to this document kind, matching the
         ' DocName set in OnAddNew.
-        mData.Attributes(ISAFObjectAttributeEnum.censorQueryFilter) = "SELECT * FROM CADocument WHERE DocName='CDAmortizing'"
+        mData.Attributes(ISAFObjectAttributeEnum.SAFSelectQuery) = "SELECT * FROM CADocument WHERE DocName='CDAmortizing'"
         mData.Query = "SELECT * FROM CDAMORTIZING"
     End Sub
 	
@@ -2513,7 +2513,7 @@ Err1:
             If IsReference(value) AndAlso Not TypeOf value Is String Then
                 mData.Field(pIndex) = value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                mData.let_Attributes(ISAFObjectAttributeEnum.censorAllowUpdateChilds, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
                 Dim Pos As Integer = InStr(1, pIndex, ".")
                 CType(mData.Field(Left(pIndex, Pos - 1)), ISAFObject).Field(Mid(pIndex, Pos + 1)) = value
             Else
@@ -2563,11 +2563,11 @@ Err1:
 
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.IsValid
         Get
-            ' On failure, the inner error text is kept so that Attributes(censorErrDesc) can
+            ' On failure, the inner error text is kept so that Attributes(SAFErrorDescription) can
             ' return it.
             Dim _IsValid As Boolean = mData.IsValid
             If Not _IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.censorErrDesc)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             ElseIf mData.EOF Then
                 Return True
@@ -2588,7 +2588,7 @@ Err1:
     Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Attributes
         Get
             Select Case index
-                Case ISAFObjectAttributeEnum.censorSupressQuery
+                Case ISAFObjectAttributeEnum.SafObjectClusteredDef
                     Dim Params As ISAFParams
                     Params = mSAFConnect.Parent.newISAFParams
                     ParamsValue(Params, "I_CDAmortizing_IDSDINVOICE", "Field_1") = "IDSDINVOICE"
@@ -2597,7 +2597,7 @@ Err1:
                     ParamsValue(Params, "Clustered") = "IDREF"
                     ParamsValue(Params, "Primary") = "IDREF"
                     Return Params
-                Case ISAFObjectAttributeEnum.censorQueryChilds
+                Case ISAFObjectAttributeEnum.SAFDependencies
                     Dim Childs(,) As Object
                     ' Bounds are inclusive: 38 child entries in rows 0 to 37, each holding the
                     ' object name, key column and a flag. Adding an entry needs a larger bound.
@@ -2641,7 +2641,7 @@ Err1:
                     Childs(36, 0) = "BPGLedgerRow" : Childs(36, 1) = "IDGDOCUMENT" : Childs(36, 2) = False
                     Childs(37, 0) = "VPIKMDInf" : Childs(37, 1) = "IDGDOCUMENT" : Childs(37, 2) = False
                     Return Childs
-                Case ISAFObjectAttributeEnum.censorErrDesc
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 ' Both attributes report False whatever the inner object says.
                 Case ISAFObjectAttributeEnum.censorDeleteChildsFlag

@@ -18,12 +18,12 @@ Imports Mellaria.SAF.SAFTypeLibNET
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' Written only by a failed IsValid and read through la_ErrorDescription.
+    ''' Written only by a failed IsValid and read through SAFErrorDescription.
     ''' </summary>
     Private mErrorDescription As String = ""
 
     ''' <summary>
-    ''' Runs after mData.AddNew. DocName must stay equal to the la_BQuery filter set in InitFields.
+    ''' Runs after mData.AddNew. DocName must stay equal to the SAFSelectQuery filter set in InitFields.
     ''' </summary>
     Private Sub OnAddNew()
         mData.let_Field("DocName", "CDConsumption")
@@ -81,7 +81,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
 
         ' Only a record being created is touched here; an edited record keeps whatever PartnerName
         ' it holds, including an empty one.
-        lIsCreated = mData.Attributes(ISAFObjectAttributeEnum.la_IsCreated)
+        lIsCreated = mData.Attributes(ISAFObjectAttributeEnum.SAFIsNew)
         If lIsCreated Then
             ' An empty partner name becomes a single space. PARTNERNAME is declared la_NotNull in
             ' InitFields.
@@ -655,7 +655,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
 
         lField = lFields.NewField
         With lField
-            ' Source of the GDocRel link kept by AfterUpdate, where 0 means no invoice. la_RSQuery
+            ' Source of the GDocRel link kept by AfterUpdate, where 0 means no invoice. SafObjectClusteredDef
             ' also lists it as an index column.
             .Name = "IDSDINVOICE"
             .FType = SAFDataType.la_int
@@ -715,7 +715,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
         lField = lFields.NewField
         With lField
             ' Unique index: at most one record per IDREF. The GDOCUMENT, CADOCROW and GDPROMPTDATE
-            ' links join through it, and la_RSQuery names it as Primary and Clustered.
+            ' links join through it, and SafObjectClusteredDef names it as Primary and Clustered.
             .Name = "IDREF"
             .FType = SAFDataType.la_int
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
@@ -1797,7 +1797,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
 
         ' The base query reads CADocument filtered by the DocName that OnAddNew writes, so a
         ' record saved under another DocName would not come back through this object.
-        mData.Attributes(ISAFObjectAttributeEnum.la_BQuery) = "SELECT * FROM CADocument WHERE DocName='CDConsumption'"
+        mData.Attributes(ISAFObjectAttributeEnum.SAFSelectQuery) = "SELECT * FROM CADocument WHERE DocName='CDConsumption'"
         mData.Query = "SELECT * FROM CDCONSUMPTION"
     End Sub
 
@@ -1915,7 +1915,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
                 If lPos > 0 Then
                     ' This record is flagged as changed before the write, because the value lands
                     ' in another object and none of this record's own fields is written.
-                    mData.let_Attributes(ISAFObjectAttributeEnum.la_IsChanged, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
                     lObj = mData.Field(Left(pIndex, lPos - 1))
                     lObj.Field(Mid(pIndex, lPos + 1)) = Value
                 Else
@@ -1965,7 +1965,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
     End Property
 
     ''' <summary>
-    ''' A failed check copies mData's error text into mErrorDescription, which la_ErrorDescription
+    ''' A failed check copies mData's error text into mErrorDescription, which SAFErrorDescription
     ''' returns. The text stays until the next failed check. Once lValid is True, both remaining
     ''' branches return True.
     ''' </summary>
@@ -1975,7 +1975,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
 
             lValid = mData.IsValid
             If Not lValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.la_ErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             Else
                 If mData.EOF Then
@@ -2003,7 +2003,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
                 ' A new set is built on each read. The three I_CDConsumption_ entries name
                 ' IDSDINVOICE, IDPDINVOICE and IDGRARTICLE, which are declared with la_indexNORMAL
                 ' in InitFields.
-                Case ISAFObjectAttributeEnum.la_RSQuery
+                Case ISAFObjectAttributeEnum.SafObjectClusteredDef
                     Dim lParams As SAFParamsTypeLib.ISAFParams
 
                     lParams = mSAFConnect.Parent.NewISAFParams
@@ -2013,7 +2013,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
                     SAF.ServFunctions.SAFServFunctions.ParamsValue(lParams, "Clustered") = "IDREF"
                     SAF.ServFunctions.SAFServFunctions.ParamsValue(lParams, "Primary") = "IDREF"
                     Return lParams
-                Case ISAFObjectAttributeEnum.la_DefaultLinks
+                Case ISAFObjectAttributeEnum.SAFDependencies
                     Dim Attrs(,) As Object
 
                     ' Bounds are inclusive, so this gives 38 rows (0 to 37) of 3 columns: object
@@ -2176,7 +2176,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
                     Attrs(37, 2) = False
 
                     Return Attrs
-                Case ISAFObjectAttributeEnum.la_ErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 ' These attributes are answered here and never reach mData.
                 Case ISAFObjectAttributeEnum.la_BHasMultiOwners

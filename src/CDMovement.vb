@@ -22,7 +22,7 @@ Public Class CDMovement
     Private mParent As ISAFObject
 
     ''' <summary>
-    ''' Holds the message returned for SAFOA_LASTERROR_DESC; only IsValid writes it.
+    ''' Holds the message returned for SAFErrorDescription; only IsValid writes it.
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -89,7 +89,7 @@ Public Class CDMovement
         '   BECAUSE WHEN ODDINGDOC SOURCE OF GDOCUMENT IS NULL ERRROR APPEARED
         '   SAFFinDocument 1836
         '----------------------------------------------------------------------------
-        lIsCreated = mData.Attributes(SAFOrganizSumConfirm)
+        lIsCreated = mData.Attributes(ISAFObjectAttributeEnum.SAFIsNew)
         If lIsCreated Then
             If CStr(mData.Field("PartnerName")) = "" Then mData.let_Field("PartnerName", " ")
         End If
@@ -637,8 +637,8 @@ Public Class CDMovement
             .FType = SAFDT_LONG
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
-            ' IDREF is the only field with SAFIDX_PRIMARY, and SAFOA_ADJUSTPARAMS names it as both
-            ' primary and clustered key.
+            ' IDREF is the only field with SAFIDX_PRIMARY, and SafObjectClusteredDef names it as
+            ' both primary and clustered key.
             .IndexType = SAFIDX_PRIMARY
         End With
         mFlds.Add(nFld)
@@ -1138,7 +1138,7 @@ Public Class CDMovement
         mFlds.Add(nFld)
 
         ' PREVDOCREL and NEXTDOCREL both read GDOCREL, one by IDPREVDOC and one by IDNEXTDOC,
-        ' matching the two GDocRel rows in SAFOA_DEFDEPENDS.
+        ' matching the two GDocRel rows in SAFDependencies.
         nFld = mFlds.newField
         With nFld
             .Name = "PREVDOCREL"
@@ -1624,7 +1624,7 @@ Public Class CDMovement
 
         ' The default query keeps only CADocument rows whose DocName is 'CDMovement', the value
         ' that OnAddNew writes into every new record. The two must change together.
-        mData.Attributes(SAFOC_DEFAULTQUERY) = "SELECT * FROM CADocument WHERE DocName='CDMovement'"
+        mData.Attributes(ISAFObjectAttributeEnum.SAFSelectQuery) = "SELECT * FROM CADocument WHERE DocName='CDMovement'"
         mData.Query = "SELECT * FROM CDMOVEMENT"
 
     End Sub
@@ -1738,9 +1738,9 @@ Public Class CDMovement
                 ' characters, "GDOCUMENT", and Mid from position 11 gives "DOCNO". Only the first
                 ' dot is split here, so "A.B.C" hands "B.C" to the linked object's own setter.
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    ' SAFFO_LINKED_FIELDS is set before the linked value is written, and only on
+                    ' SAFObjectSplitFields is set before the linked value is written, and only on
                     ' this dotted path.
-                    mData.let_Attributes(SAFFO_LINKED_FIELDS, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
 
                     Dim pos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     Dim lObj As ISAFObject
@@ -1800,9 +1800,9 @@ Public Class CDMovement
             Dim lRet As Boolean
 
             ' The error text is copied only when validation fails. A later successful check leaves
-            ' the previous message in place for SAFOA_LASTERROR_DESC.
+            ' the previous message in place for SAFErrorDescription.
             lRet = mData.IsValid
-            If Not lRet Then mErrorDescription = CStr(mData.Attributes(SAFOA_LASTERROR_DESC)) : Return False
+            If Not lRet Then mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)) : Return False
             If mData.EOF Then
                 Return True
             End If
@@ -1826,7 +1826,7 @@ Public Class CDMovement
             Select Case index
                 ' A new params object is built on every read, so a caller may change the result
                 ' without affecting later reads.
-                Case SAFOA_ADJUSTPARAMS
+                Case ISAFObjectAttributeEnum.SafObjectClusteredDef
                     lparams = mSAFConnect.Parent.newISAFParams
                     ' The three index entries name IDSDINVOICE, IDPDINVOICE and IDGRARTICLE, which
                     ' also carry SAFIDX_NORMAL in InitFields. A renamed field must be changed in
@@ -1839,7 +1839,7 @@ Public Class CDMovement
                     ParamsValue(lparams, "Clustered") = "IDREF"
                     ParamsValue(lparams, "Primary") = "IDREF"
                     Return lparams
-                Case SAFOA_DEFDEPENDS
+                Case ISAFObjectAttributeEnum.SAFDependencies
                     ' ReDim bounds are inclusive upper indexes, so (37, 2) gives 38 rows of three
                     ' columns. Adding an entry means raising 37 and filling every column of the
                     ' new row. Column 0 names a dependent object and column 1 the column in it
@@ -1889,7 +1889,7 @@ Public Class CDMovement
                     ldepends(36, 0) = "BPGLedgerRow" : ldepends(36, 1) = "IDGDOCUMENT" : ldepends(36, 2) = False
                     ldepends(37, 0) = "VPIKMDInf" : ldepends(37, 1) = "IDGDOCUMENT" : ldepends(37, 2) = False
                     Return ldepends
-                Case SAFOA_LASTERROR_DESC
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 Case SAFOA_HASHELP
                     Return False

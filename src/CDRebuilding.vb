@@ -27,7 +27,7 @@ Public Class CDRebuilding
 	Private mData As SAFTypeLibNET.ISAFObject
 	Private mParent As SAFTypeLibNET.ISAFObject
 	''' <summary>
-	''' Holds the text of the last failed IsValid check and is returned for SAFValidateErrors.
+	''' Holds the text of the last failed IsValid check and is returned for SAFErrorDescription.
 	''' </summary>
 	Private mErrorDescription As String = ""
 
@@ -91,7 +91,7 @@ Public Class CDRebuilding
 
         ' The new-record flag is read at the start, so the blank-partner rule below applies only
         ' to inserts.
-        lIsNew = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFFlagNew)
+        lIsNew = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFIsNew)
         If lIsNew Then
             ' Only for new records: an empty partner name is stored as one space. Records that
             ' already exist keep whatever value they hold.
@@ -1802,7 +1802,7 @@ Public Class CDRebuilding
         lField = lFields.newField
         With lField
             ' Two links reach SAFBTRANSACTION, one through IDSOURCEDOC and one through
-            ' IDGDOCUMENT, matching its two rows in SAFMembers.
+            ' IDGDOCUMENT, matching its two rows in SAFDependencies.
             .Name = "SAFBTRANSACTION"
             .FType = SAFTypeLibNET.SAFDataType.SAFObject
             .Attributes(ISAFFieldAttributeEnum.SAFFlagNotNull) = True
@@ -1947,7 +1947,7 @@ Public Class CDRebuilding
         lFields.Add(lField)
 
         '-----------------------------------------------------------------------------------
-        mData.Attributes(ISAFObjectAttributeEnum.SAFReadOnlyConstraint) = "SELECT * FROM CADocument WHERE DocName='CDRebuilding'"
+        mData.Attributes(ISAFObjectAttributeEnum.SAFSelectQuery) = "SELECT * FROM CADocument WHERE DocName='CDRebuilding'"
         ' Reads come from CDREBUILDING, while the read-only constraint above names CADocument.
         mData.Query = "SELECT * FROM CDREBUILDING"
         '-----------------------------------------------------------------------------------
@@ -2062,7 +2062,7 @@ Public Class CDRebuilding
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
                     ' The local-query default is switched on before the link is fetched and is not
                     ' switched back here, so it stays on for later reads of this object.
-                    mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFDefaultLocalQuery) = True
+                    mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFObjectSplitFields) = True
                     lPos = InStr(1, pIndex, ".", CompareMethod.Binary)
                     ' The part before the dot must name an object-typed link field. For
                     ' "PARTNER.X" the dot is at position 8: Left gives "PARTNER" (7 characters)
@@ -2124,9 +2124,9 @@ Public Class CDRebuilding
 
             If Not lIsValid Then
                 ' The validation text is copied before False is returned, and
-                ' Attributes(SAFValidateErrors) returns this copy, not mData's. A later successful
+                ' Attributes(SAFErrorDescription) returns this copy, not mData's. A later successful
                 ' check does not clear it.
-                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFValidateErrors)
+                mErrorDescription = mData.Attributes(SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             Else
                 ' An empty set, at EOF, counts as valid.
@@ -2155,7 +2155,7 @@ Public Class CDRebuilding
             Dim lParams As SAFParamsTypeLib.ISAFParams
             Dim lDetailsConstraint(,) As Object
             Select Case index
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFDetailsConstraint
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SafObjectClusteredDef
                     ' Index definitions: three named single-field indexes, each called
                     ' I_CDRebuilding_ followed by its field, plus IDREF as both the clustered and
                     ' the primary index.
@@ -2166,7 +2166,7 @@ Public Class CDRebuilding
                     SAFServFunctions.ParamsValue(lParams, "Clustered") = "IDREF"
                     SAFServFunctions.ParamsValue(lParams, "Primary") = "IDREF"
                     Return lParams
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFMembers
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFDependencies
                     ' VB array bounds are inclusive, so (37, 2) gives 38 rows of three columns. To
                     ' add a member, raise the first bound; writing row 38 without doing so fails.
                     ' Each row holds the member object, the field in it that points to this
@@ -2224,7 +2224,7 @@ Public Class CDRebuilding
                     lDetailsConstraint(37, 0) = "VPIKMDInf" : lDetailsConstraint(37, 1) = "IDGDOCUMENT" : lDetailsConstraint(37, 2) = False
 
                     Return lDetailsConstraint
-                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFValidateErrors
+                Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 ' These three answers are fixed here and never taken from mData, whatever mData
                 ' reports.
@@ -2236,7 +2236,7 @@ Public Class CDRebuilding
                     ' The class id is returned as a fixed constant, not taken from mData.
                     Return 3058
                 Case Else
-                    ' Every other attribute, including SAFValidateErrors for mData's own use,
+                    ' Every other attribute, including SAFErrorDescription for mData's own use,
                     ' passes through to the inner object.
                     Return mData.Attributes(index)
             End Select

@@ -90,9 +90,9 @@ Public Class CDReceipts
         Dim lParams As ISAFParams
         Dim lIsCreated As Boolean
 
-        ' SAFIsCreated is read before DocUpdate runs. Only records that are not yet saved get the
+        ' SAFIsNew is read before DocUpdate runs. Only records that are not yet saved get the
         ' blank-name substitution below.
-        lIsCreated = mData.Attributes(ISAFObjectAttributeEnum.SAFIsCreated)
+        lIsCreated = mData.Attributes(ISAFObjectAttributeEnum.SAFIsNew)
         If lIsCreated Then
             ' On a new record an empty PartnerName is stored as a single space, so the field is
             ' not saved empty. Option Compare Text applies to this comparison.
@@ -2078,7 +2078,7 @@ Public Class CDReceipts
 
         ' This filter keeps to rows whose DocName is 'CDReceipts', the value OnAddNew writes. A
         ' record with a different DocName is not found by this query.
-        mData.Attributes(ISAFObjectAttributeEnum.SAFFindFirstSQL) = "SELECT * FROM CADocument WHERE DocName='CDReceipts'"
+        mData.Attributes(ISAFObjectAttributeEnum.SAFSelectQuery) = "SELECT * FROM CADocument WHERE DocName='CDReceipts'"
 
         ' This is the default query for loading records of this type.
         mData.Query = "SELECT * FROM CDRECEIPTS"
@@ -2181,9 +2181,9 @@ Public Class CDReceipts
                 Dim lDotIndex As Integer
                 Dim lField As ISAFObject
 
-                ' SAFUseLocks is switched on for mData before the linked object is changed, and
+                ' SAFObjectSplitFields is switched on for mData before the linked object is changed, and
                 ' this code never switches it off again.
-                mData.let_Attributes(ISAFObjectAttributeEnum.SAFUseLocks, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
 
                 lDotIndex = InStr(1, pIndex, ".")
                 lField = mData.Field(Left(pIndex, lDotIndex - 1))
@@ -2265,7 +2265,7 @@ Public Class CDReceipts
             Select Case index
                 ' Describes the insert-time setup: three indexes, each on a single link field,
                 ' plus IDREF as both the clustered and the primary key.
-                Case ISAFObjectAttributeEnum.SAFInsertParams
+                Case ISAFObjectAttributeEnum.SafObjectClusteredDef
                     lParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(lParams, "I_CDReceipts_IDSDINVOICE", "Field_1") = "IDSDINVOICE"
                     ParamsValue(lParams, "I_CDReceipts_IDPDINVOICE", "Field_1") = "IDPDINVOICE"

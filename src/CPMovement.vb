@@ -1454,11 +1454,11 @@ Cancelled:
 
                 ' A dotted name writes into a field of a linked sub-object, splitting at the first
                 ' dot only: "CPMOVEMENTROW.X.Y" sets field "X.Y" on the object held in
-                ' CPMOVEMENTROW. AggregateXSubObj is switched on first and is not switched off
+                ' CPMOVEMENTROW. SAFObjectSplitFields is switched on first and is not switched off
                 ' here. The getter passes dotted names to mData unchanged.
                 If InStr(1, pIndex, ".", vbBinaryCompare) > 0 Then
 
-                    mData.let_Attributes(ISAFObjectAttributeEnum.AggregateXSubObj, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
                     pos = InStr(1, pIndex, ".", vbBinaryCompare)
                     obj = CType(mData.Field(Left(pIndex, pos - 1)), ISAFObject)
                     obj.Field(Mid(pIndex, pos + 1)) = Value
@@ -1533,11 +1533,11 @@ Cancelled:
 
         Get
             ' mData's error text is copied into mErrorDescription only on failure. A later
-            ' successful check keeps the old text, which the ErrorDescription attribute goes on
+            ' successful check keeps the old text, which the SAFErrorDescription attribute goes on
             ' returning.
             Dim fIsValid As Boolean = mData.IsValid
             If Not fIsValid Then
-                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.ErrorDescription))
+                mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
                 Return False
             End If
 
@@ -1577,7 +1577,7 @@ Cancelled:
 
                     Return params
 
-                Case ISAFObjectAttributeEnum.SafObjectLinksDef
+                Case ISAFObjectAttributeEnum.SAFDependencies
 
                     Dim array_lnk(0, 2) As Object
 
@@ -1587,7 +1587,7 @@ Cancelled:
 
                     Return array_lnk
 
-                Case ISAFObjectAttributeEnum.ErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
 
                     Return mErrorDescription
 

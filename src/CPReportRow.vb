@@ -210,7 +210,7 @@ Public Class CPReportRow
             .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             ' This secondary key corresponds to the I_CPReportRow_IDCPREPORT index listed under
-            ' safObjPARAMS_LIST.
+            ' SafObjectClusteredDef.
             .IndexType = IndexTypeEnum.safIdxSECONDARYKEY
         End With
         Call ff.Add(f)
@@ -556,7 +556,7 @@ Public Class CPReportRow
         ' and propInd "ID". With "A.B.C", propInd is "B.C", which the linked object's own Field
         ' setter then handles.
         If InStr(1, pIndex, ".") > 0 Then
-          mData.let_Attributes(ISAFObjectAttributeEnum.safObjATTLISTENING, True)
+          mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
           Dim ind As Integer = InStr(1, pIndex, ".")
           Dim topInd As String = Left(pIndex, ind - 1)
           Dim propInd As String = Mid(pIndex, ind + 1)
@@ -612,7 +612,7 @@ Public Class CPReportRow
 
   ''' <summary>
   ''' When mData fails validation, its error text is copied into mErrorDescription so that
-  ''' Attributes(safObjERRDESC) can return it. A passing check leaves the previous text in place.
+  ''' Attributes(SAFErrorDescription) can return it. A passing check leaves the previous text in place.
   ''' </summary>
   Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
     Get
@@ -621,7 +621,7 @@ Public Class CPReportRow
       res = mData.IsValid
 
       If Not res Then
-        mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.safObjERRDESC))
+        mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
         Return False
       End If
 
@@ -647,7 +647,7 @@ Public Class CPReportRow
       ' goes through to mData.
       Select Case index
 
-        Case ISAFObjectAttributeEnum.safObjPARAMS_LIST
+        Case ISAFObjectAttributeEnum.SafObjectClusteredDef
           ' A new parameter set is built on each call. ID is both the clustered key and the
           ' primary key, and one secondary index covers IDCPREPORT.
           Dim defParams As ISAFParams = mSAFConnect.Parent.newISAFParams
@@ -658,7 +658,7 @@ Public Class CPReportRow
           SAFServFunctions.ParamsValue(defParams, "I_CPReportRow_IDCPREPORT", "Field_1") = "IDCPREPORT"
           Return defParams
 
-        Case ISAFObjectAttributeEnum.safObjERRDESC
+        Case ISAFObjectAttributeEnum.SAFErrorDescription
           ' This is the text stored by IsValid, not mData's own error attribute. It is "" until a
           ' validation has failed.
           Return mErrorDescription

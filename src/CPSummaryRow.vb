@@ -45,7 +45,7 @@ Public Class CPSummaryRow
     End Function
 
     ''' <summary>
-    ''' Set only when IsValid fails, and read back through the SAFObjectAttrErrorDescription
+    ''' Set only when IsValid fails, and read back through the SAFErrorDescription
     ''' attribute.
     ''' </summary>
     Private mErrorDescription As String = ""
@@ -673,12 +673,12 @@ Public Class CPSummaryRow
     Private ReadOnly Property IsValid() As Boolean Implements ISAFObject.IsValid
       Get
         ' On failure the inner error text is copied into mErrorDescription. That is the text the
-        ' ErrorDescription attribute returns. A later successful check does not clear it.
+        ' SAFErrorDescription attribute returns. A later successful check does not clear it.
         Dim valid As Boolean = mData.IsValid
         If Not valid Then
           ' The description is read as an attribute of the inner object, not returned by IsValid
           ' itself.
-          mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFObjectAttrErrorDescription))
+          mErrorDescription = CStr(mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription))
           Return False
         End If
         ' This branch is reached only when valid is True, so the property returns True here
@@ -709,7 +709,7 @@ Public Class CPSummaryRow
          Select Case index
          ' This index layout must match InitFields. ID is the clustered primary key, and
          ' IDCPSUMMARY is the one foreign key given an index there.
-         Case ISAFObjectAttributeEnum.SAFObjectAttrDefaultStructure
+         Case ISAFObjectAttributeEnum.SafObjectClusteredDef
             ' A new params object is built on every read, so callers get a separate copy each
             ' time.
             Dim params As ISAFParams = mSAFConnect.Parent.newISAFParams
@@ -717,7 +717,7 @@ Public Class CPSummaryRow
             ParamsValue(params, "Primary") = "ID"
             ParamsValue(params, "I_CPSummaryRow_IDCPSUMMARY", "Field_1") = "IDCPSUMMARY"
             Return params
-         Case ISAFObjectAttributeEnum.SAFObjectAttrErrorDescription
+         Case ISAFObjectAttributeEnum.SAFErrorDescription
             Return mErrorDescription
          ' ReadOnly and HandlerEvent always read False from this object and are never forwarded to
          ' mData. Every other attribute falls through to mData.

@@ -20,9 +20,9 @@ Implements ISAFObject
   Public ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
     Get
       ' The inner object's validity is checked first, and its error text is copied so the
-      ' ATT_ERRORS_DESCRIPTION getter can return it.
+      ' SAFErrorDescription getter can return it.
       If mData.IsValid = False Then
-        mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.ATT_ERRORS_DESCRIPTION)
+        mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
         Return False
       End If
       ' With no current record there is no Code to check, so the object counts as valid.
@@ -173,7 +173,7 @@ Implements ISAFObject
       .Attributes(ISAFFieldAttributeEnum.ATT_CASEINSENSITIVE) = True
       .Attributes(ISAFFieldAttributeEnum.ATT_SYSTEM) = True
       ' DXCODE and CODE are the unique indexes. They must stay in step with
-      ' U_CRCapitalAssets_DXCODE and U_CRCapitalAssets_CODE in ATT_UNIQUEDEFINITION.
+      ' U_CRCapitalAssets_DXCODE and U_CRCapitalAssets_CODE in SafObjectClusteredDef.
       .IndexType = IndexTypeEnum.INDEX_UNIQUE
     End With
     list.Add(wField)
@@ -440,11 +440,11 @@ Implements ISAFObject
     wError = SAFServFunctions.CheckUniqueFields(mData)
 
     ' A duplicate cancels the pending edit and writes the message to the inner object's error
-    ' description and to mErrorDescription, which this class's ATT_ERRORS_DESCRIPTION getter returns.
+    ' description and to mErrorDescription, which this class's SAFErrorDescription getter returns.
     If wError <> "" Then
       ISAFObject_CancelUpdate()
       mData.Attributes(ISAFObjectAttributeEnum.ATT_ISSILENT) = False
-      mData.Attributes(ISAFObjectAttributeEnum.ATT_ERRORS_DESCRIPTION) = wError
+      mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription) = wError
       mErrorDescription = wError
       Return False
     End If
@@ -530,8 +530,8 @@ Implements ISAFObject
         ' linked object and "CODE" is set on it. Binary compare is used because the file sets
         ' Option Compare Text.
         If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-          ' ATT_ALLOWLINKSETFIELDS is switched on here and never switched back in this class.
-          mData.let_Attributes(ISAFObjectAttributeEnum.ATT_ALLOWLINKSETFIELDS, True)
+          ' SAFObjectSplitFields is switched on here and never switched back in this class.
+          mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
           Dim wPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
           CType(mData.Field(Left(pIndex, wPos - 1)), ISAFObject).Field(Mid(pIndex, wPos + 1)) = Value
         Else
@@ -591,7 +591,7 @@ Implements ISAFObject
 
         ' This index list mirrors the IndexType settings in InitFields. IDGRUNIT and IDSAFFILE
         ' carry no index in either place.
-        Case ISAFObjectAttributeEnum.ATT_UNIQUEDEFINITION
+        Case ISAFObjectAttributeEnum.SafObjectClusteredDef
           Dim wParams As ISAFParams
           wParams = mSAFConnect.Parent.newISAFParams
           SAFServFunctions.ParamsValue(wParams, "Clustered") = "ID"
@@ -610,12 +610,12 @@ Implements ISAFObject
           SAFServFunctions.ParamsValue(wParams, "I_CRCapitalAssets_IDEXPENSEACCOUNT", "Field_1") = "IDEXPENSEACCOUNT"
           Return wParams
 
-        Case ISAFObjectAttributeEnum.ATT_LINKED_FROM
+        Case ISAFObjectAttributeEnum.SAFDependencies
           ' Each row gives the linking object, its foreign-key field to this object, and a flag.
           Dim linked_from(,) As Object = {{"CADocRow", "IDCRCAPITALASSETS", True}, {"CPMovementRow", "IDCRCAPITALASSETS", False}, {"CPReportRow", "IDCRCAPITALASSETS", False}, {"CPSummaryRow", "IDCRCAPITALASSETS", False}}
           Return linked_from
 
-        Case ISAFObjectAttributeEnum.ATT_ERRORS_DESCRIPTION
+        Case ISAFObjectAttributeEnum.SAFErrorDescription
           Return mErrorDescription
 
         ' ATT_UPDATING and ATT_RECINERROR always report False here, whatever the inner object

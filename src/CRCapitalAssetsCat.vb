@@ -17,7 +17,7 @@ Public Class CRCapitalAssetsCat
     Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             If Not mData.IsValid Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sINVALID_REASON)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             End If
             ' With no current record there is nothing to check, so the object counts as valid.
@@ -27,7 +27,7 @@ Public Class CRCapitalAssetsCat
             'Begin Custom Validation Code
             If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
                 ' The message is the translated field name followed by the translated error text.
-                ' Attributes(sINVALID_REASON) returns it.
+                ' Attributes(SAFErrorDescription) returns it.
                 mErrorDescription = _
                     mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & _
                     mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
@@ -151,7 +151,7 @@ Public Class CRCapitalAssetsCat
             .Attributes(ISAFFieldAttributeEnum.sREQUIRED) = True
             .Attributes(ISAFFieldAttributeEnum.sSYSTEM_DEFINED) = True
             ' Uniqueness comes from this index together with U_CRCapitalAssetsCat_DXCODE in
-            ' Attributes(sRECORDSET_KEYS).
+            ' Attributes(SafObjectClusteredDef).
             .IndexType = IndexTypeEnum.itUNIQUESECONDARY
         End With
         dxf.Add(df)
@@ -242,7 +242,7 @@ Public Class CRCapitalAssetsCat
             ' uniqueness message from CheckUniqueFields, with sCANCELED set to False.
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.sCANCELED) = False
-            mData.Attributes(ISAFObjectAttributeEnum.sINVALID_REASON) = wError
+            mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription) = wError
             mErrorDescription = wError
             Return False
         Else
@@ -326,9 +326,9 @@ Public Class CRCapitalAssetsCat
             Else
                 Dim pInd As Integer
                 ' A dotted name such as "Link.Name" splits at the first dot only. It sets the
-                ' field in the object held by "Link" and turns on sLINK_VALUES.
+                ' field in the object held by "Link" and turns on SAFObjectSplitFields.
                 If InStr(1, pIndex, ".") > 0 Then
-                    mData.let_Attributes(ISAFObjectAttributeEnum.sLINK_VALUES, True)
+                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
                     pInd = InStr(1, pIndex, ".")
                     CType(mData.Field(Left(pIndex, pInd - 1)), ISAFObject).Field(Mid(pIndex, pInd + 1)) = Value
                 Else
@@ -394,7 +394,7 @@ Public Class CRCapitalAssetsCat
             Select Case index
                 ' These index names and fields match InitFields: NAME is a secondary index, and
                 ' DXCODE and CODE are unique.
-                Case ISAFObjectAttributeEnum.sRECORDSET_KEYS
+                Case ISAFObjectAttributeEnum.SafObjectClusteredDef
                     vParams = mSAFConnect.Parent.newISAFParams
                     ParamsValue(vParams, "Clustered") = "ID"
                     ParamsValue(vParams, "Primary") = "ID"
@@ -408,7 +408,7 @@ Public Class CRCapitalAssetsCat
                     ParamsValue(vParams, "U_CRCapitalAssetsCat_CODE", "Field_1") = "CODE"
 
                     Return vParams
-                Case ISAFObjectAttributeEnum.sBACK_LINKS
+                Case ISAFObjectAttributeEnum.SAFDependencies
                 ' There are five rows of object name, link field and flag. CADocRow appears twice
                 ' because it links through two fields.
                 Dim result(4, 2) As Object
@@ -429,7 +429,7 @@ Public Class CRCapitalAssetsCat
                 result(4, 2) = False
                 Return result
 
-                Case ISAFObjectAttributeEnum.sINVALID_REASON
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 Case ISAFObjectAttributeEnum.sFROZEN
                     Return False

@@ -1685,7 +1685,7 @@ noMakeReport:
             End With
             .Add(F)
 
-            ' Child rows are linked by IDCPREPORT; keep this in step with the sfoLinks attribute.
+            ' Child rows are linked by IDCPREPORT; keep this in step with the SAFDependencies attribute.
             F = .newField
             With F
                 .Name = "CPREPORTROW"
@@ -1828,7 +1828,7 @@ noMakeReport:
             End If
             If InStr(1, pIndex, ".") > 0 Then
                 ' flat
-                mData.let_Attributes(ISAFObjectAttributeEnum.FlatObject, True)
+                mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
                 Dim I As Integer
                 Dim O As ISAFObject
                 ' Splits at the first dot only; the rest of the name is passed to the linked
@@ -1886,7 +1886,7 @@ noMakeReport:
             Dim R As Boolean
             R = mData.IsValid()
             If Not R Then
-                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.sfoErrorDescription)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
                 Return False
             End If
             If mData.EOF Then Return True
@@ -1909,7 +1909,7 @@ noMakeReport:
             Dim Li As Object(,)
 
             Select Case index
-                Case ISAFObjectAttributeEnum.Clustered
+                Case ISAFObjectAttributeEnum.SafObjectClusteredDef
                     R = mSAFConnect.Parent.newISAFParams
                     ParamsValue(R, "Clustered") = "ID"
                     ParamsValue(R, "Primary") = "ID"
@@ -1917,7 +1917,7 @@ noMakeReport:
 
                 ' One link, CPReportRow by IDCPREPORT; keep this in step with the CPREPORTROW
                 ' field in InitFields.
-                Case ISAFObjectAttributeEnum.sfoLinks
+                Case ISAFObjectAttributeEnum.SAFDependencies
                     ReDim Li(0, 2)
                     Li(0, 0) = "CPReportRow"
                     Li(0, 1) = "IDCPREPORT"
@@ -1925,7 +1925,7 @@ noMakeReport:
 
                     Return Li
 
-                Case ISAFObjectAttributeEnum.sfoErrorDescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
 
                 Case ISAFObjectAttributeEnum.sfoChangesPending
