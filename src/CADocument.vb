@@ -47,7 +47,7 @@ Public Class CADocument
 
             Err.Clear()
             Err.Source = "SAFServer"
-            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.ENU, SAFLanguageEnum.BGR)
+            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             Err.Raise(-2147220892)
         End If
         ' The ID goes through CInt before it is put into the SQL text, so only a number can reach
@@ -72,8 +72,8 @@ Public Class CADocument
             Err.Source = "SAFServer"
             ' The message is the translated linked-document text, a space, then the translated
             ' name of the CADocRow table.
-            Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.ENU, SAFLanguageEnum.BGR) & _
-                " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.ENU, SAFLanguageEnum.BGR)
+            Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & _
+                " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             Err.Raise(-2147220979)
         End If
         objAux = Nothing

@@ -38,7 +38,7 @@ Public Class CDAmortizing
         If mData.Field("ISCertified") Then
             Err.Clear()
             Err.Source = "SAFServer"
-            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.saflanCurrent, SAFLanguageEnum.saflanEnglish)
+            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             Err.Raise(-2147220892)
         End If
 		
@@ -51,7 +51,7 @@ Public Class CDAmortizing
 			rs = Nothing
 			Err.Clear()
 			Err.Source = "SAFServer"
-			Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.saflanCurrent, SAFLanguageEnum.saflanEnglish) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.saflanCurrent, SAFLanguageEnum.saflanEnglish)
+			Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
 			Err.Raise(-2147220979)
 		End If
 		rs = Nothing
@@ -224,7 +224,7 @@ Public Class CDAmortizing
         ' the run stops.
         If CBool(CADocument.Field("IsCertified")) Then
             If Not CallBack Is Nothing Then
-                CallBack.MsgBox(0, mSAFConnect.Parent.Translate("Err_ChangeCertifiedDoc", SAFLanguageEnum.saflanCurrent, SAFLanguageEnum.saflanEnglish), SAFMsgBoxStyle.msgboxExclamation, "", "", 0)
+                CallBack.MsgBox(0, mSAFConnect.Parent.Translate("Err_ChangeCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault), SAFMsgBoxStyle.msgboxExclamation, "", "", 0)
             End If
             GoTo Err1
         End If
@@ -236,7 +236,7 @@ Public Class CDAmortizing
             If Not CADocumentRowRS.EOF Then
                 CADocumentRowRS = Nothing
                 If Not CallBack Is Nothing Then
-                    CallBack.MsgBox(0, mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.saflanCurrent, SAFLanguageEnum.saflanEnglish) & " " & mSAFConnect.Parent.Translate("CDAmortizing", SAFLanguageEnum.saflanCurrent, SAFLanguageEnum.saflanEnglish), SAFMsgBoxStyle.msgboxExclamation, "", "", 0)
+                    CallBack.MsgBox(0, mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & mSAFConnect.Parent.Translate("CDAmortizing", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault), SAFMsgBoxStyle.msgboxExclamation, "", "", 0)
                 End If
                 GoTo Err1
             Else
@@ -256,17 +256,17 @@ Public Class CDAmortizing
         ' any other document's non-consumption row up to the document date takes effect, with rows
         ' flagged 'N' counting one month later, moved back to the first of its month. A receipt on
         ' 17 Mar flagged 'N' gives 17 Apr, and so 1 Apr.
-        CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate < " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saftypeDefault1)
+        CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate < " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
         If CInt(CADocumentRowRS.Field("C")) = 0 Then
             CADocumentRowRS = Nothing
             ' Rows of this document are excluded because they are only deleted further down.
-            CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT count(*) as C, min(DateAdd(m, case when DepreciationBegin='N' then 1 else 0 end, DocDate)) AS DDate" & vbCrLf & "FROM CADocRow" & vbCrLf & "WHERE IDCADocument<>" & CStr(IDCADocument) & " AND DocDate<=" & SQLDate(DocDate, False, False) & " AND DocName<>'CDConsumption'", "", "", "", SAFRecordSetType.saftypeDefault1)
+            CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT count(*) as C, min(DateAdd(m, case when DepreciationBegin='N' then 1 else 0 end, DocDate)) AS DDate" & vbCrLf & "FROM CADocRow" & vbCrLf & "WHERE IDCADocument<>" & CStr(IDCADocument) & " AND DocDate<=" & SQLDate(DocDate, False, False) & " AND DocName<>'CDConsumption'", "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
             If CInt(CADocumentRowRS.Field("C")) = 0 Then
                 CADocumentRowRS = Nothing
                 ' When no other rows exist, the run goes on only if an amortization row is already
                 ' dated exactly on the document date, starting from the first of that month. If
                 ' there is none, the run stops before anything is deleted.
-                CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate = " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saftypeDefault1)
+                CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate = " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
                 If CInt(CADocumentRowRS.Field("C")) = 0 Then
                     GoTo Err1
                 Else
@@ -284,13 +284,13 @@ Public Class CDAmortizing
 
         ' Repeats the derivation above with the same queries; PrevDocDate from this pass is the
         ' value carried on.
-        CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate < " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saftypeDefault1)
+        CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate < " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
         If CInt(CADocumentRowRS.Field("C")) = 0 Then
             CADocumentRowRS = Nothing
-            CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT count(*) as C, min(DateAdd(m, case when DepreciationBegin='N' then 1 else 0 end, DocDate)) AS DDate" & vbCrLf & "FROM CADocRow" & vbCrLf & "WHERE IDCADocument<>" & CStr(IDCADocument) & " AND DocDate<=" & SQLDate(DocDate, False, False) & " AND DocName<>'CDConsumption'", "", "", "", SAFRecordSetType.saftypeDefault1)
+            CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT count(*) as C, min(DateAdd(m, case when DepreciationBegin='N' then 1 else 0 end, DocDate)) AS DDate" & vbCrLf & "FROM CADocRow" & vbCrLf & "WHERE IDCADocument<>" & CStr(IDCADocument) & " AND DocDate<=" & SQLDate(DocDate, False, False) & " AND DocName<>'CDConsumption'", "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
             If CInt(CADocumentRowRS.Field("C")) = 0 Then
                 CADocumentRowRS = Nothing
-                CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate = " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saftypeDefault1)
+                CADocumentRowRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate = " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
                 If CInt(CADocumentRowRS.Field("C")) = 0 Then
                     GoTo Err1
                 Else
@@ -324,7 +324,7 @@ Public Class CDAmortizing
         ' Years come newest first, and the newest is skipped. AccBookingDate is the second-newest
         ' year begin plus one day, replaced by the third-newest plus one day when a third year
         ' exists. Rows beyond the third are not read.
-        AccountingYearRS = mSAFConnect.Parent.InitObject("SELECT AccYearBegin FROM BRAccountingYear ORDER BY AccYearBegin DESC", "", "", "", SAFRecordSetType.saftypeDefault1)
+        AccountingYearRS = mSAFConnect.Parent.InitObject("SELECT AccYearBegin FROM BRAccountingYear ORDER BY AccYearBegin DESC", "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
         With AccountingYearRS
             If Not .EOF Then
                 .NextRec()
@@ -345,15 +345,15 @@ Public Class CDAmortizing
         ' every row up to the document date, from reading them back, and it makes a rerun replace
         ' rows rather than add to them. The delete comes after the certified, later-document and
         ' start-date checks, so a refused run leaves the rows untouched.
-        mSAFConnect.ExecuteSQL("DELETE FROM CADocRow WHERE IDCADocument = " & CStr(IDCADocument), SQLExecuteEnum.sqlexecDefault)
+        mSAFConnect.ExecuteSQL("DELETE FROM CADocRow WHERE IDCADocument = " & CStr(IDCADocument), SQLExecuteEnum.saExecNoLogs)
 
-        AccountingYearRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate < " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saftypeDefault1)
+        AccountingYearRS = mSAFConnect.Parent.InitObject("SELECT Count(*) as C, Max(DocDate) AS DDate FROM CADocRow WHERE DocName = 'CDAmortizing' AND DocDate < " & SQLDate(DocDate, False, False), "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
         ' No amortization rows before this document: every row up to the document date is replayed
         ' from the start with no opening balances. PrevDocDate from the derivation above then
         ' decides which months get written.
         If CInt(AccountingYearRS.Field("C")) = 0 Then
             AccountingYearRS = Nothing
-            AccountingYearRS = mSAFConnect.Parent.InitObject("SELECT R.*, R.DocName AS DName, R.DepreciationRate AS DRate FROM CADocRow R " & "WHERE R.DocDate <= " & SQLDate(DocDate, False, False) & " ORDER BY R.IDCRCapitalAssets, R.DocDate, R.ID", "", "", "", SAFRecordSetType.saftypeDefault1)
+            AccountingYearRS = mSAFConnect.Parent.InitObject("SELECT R.*, R.DocName AS DName, R.DepreciationRate AS DRate FROM CADocRow R " & "WHERE R.DocDate <= " & SQLDate(DocDate, False, False) & " ORDER BY R.IDCRCapitalAssets, R.DocDate, R.ID", "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
         Else
             ' Rows written here carry the last day of their month, so the day after the latest one
             ' is the first of the next month: 31 Jan gives 1 Feb.
@@ -375,29 +375,29 @@ Public Class CDAmortizing
             ' created again. The name carries the user ID, so different users get separate tables.
             ' Errors are ignored here so a failed drop does not stop the run; a real name clash
             ' still fails at CREATE TABLE and goes to Err1.
-            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & CPMovementTable & "', N'U') IS NOT NULL DROP TABLE " & CPMovementTable, SQLExecuteEnum.sqlexecDefault)
+            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & CPMovementTable & "', N'U') IS NOT NULL DROP TABLE " & CPMovementTable, SQLExecuteEnum.saExecNoLogs)
             On Error GoTo Err1
-            mSAFConnect.ExecuteSQL("CREATE TABLE " & CPMovementTable & " (IDCRCapitalAssets int, DocDate datetime, RateDate datetime)", SQLExecuteEnum.sqlexecDefault)
+            mSAFConnect.ExecuteSQL("CREATE TABLE " & CPMovementTable & " (IDCRCapitalAssets int, DocDate datetime, RateDate datetime)", SQLExecuteEnum.saExecNoLogs)
             ' Per asset, RateDate is the latest receipt, movement or rebuilding date before
             ' PrevDocDate. DocDate is the latest receipt or movement date before PrevDocDate. The
             ' left join keeps only those two kinds in R2, so rebuilding rows add null there, and
             ' Max skips nulls. An asset whose only earlier rows are rebuildings gets a null
             ' DocDate.
-            mSAFConnect.ExecuteSQL("INSERT INTO " & CPMovementTable & "(IDCRCapitalAssets, RateDate, DocDate) SELECT R.IDCRCapitalAssets, Max(R.DocDate), Max(R2.DocDate) FROM CADocRow R  left join ( select * from cadocrow rx where rx.docname in ('CDReceipts', 'CDMovement') and rx.docdate < " & SQLDate(PrevDocDate, False, False) & ") R2 on R2.ID=R.ID WHERE R.DocName IN ('CDReceipts', 'CDMovement', 'CDRebuilding') AND R.DocDate < " & SQLDate(PrevDocDate, False, False) & " GROUP BY R.IDCRCapitalAssets", SQLExecuteEnum.sqlexecDefault)
+            mSAFConnect.ExecuteSQL("INSERT INTO " & CPMovementTable & "(IDCRCapitalAssets, RateDate, DocDate) SELECT R.IDCRCapitalAssets, Max(R.DocDate), Max(R2.DocDate) FROM CADocRow R  left join ( select * from cadocrow rx where rx.docname in ('CDReceipts', 'CDMovement') and rx.docdate < " & SQLDate(PrevDocDate, False, False) & ") R2 on R2.ID=R.ID WHERE R.DocName IN ('CDReceipts', 'CDMovement', 'CDRebuilding') AND R.DocDate < " & SQLDate(PrevDocDate, False, False) & " GROUP BY R.IDCRCapitalAssets", SQLExecuteEnum.saExecNoLogs)
             mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & CPMovementTable & " (IDCRCapitalAssets)", SQLExecuteEnum.sqlexecIndex)
             mSAFConnect.ExecuteSQL("CREATE INDEX DocDate ON " & CPMovementTable & " (DocDate)", SQLExecuteEnum.sqlexecIndex)
 
             ActionsTable = "tmpCPReport4_" & CStr(mSAFConnect.UserID)
             On Error Resume Next
-            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & ActionsTable & "', N'U') IS NOT NULL DROP TABLE " & ActionsTable, SQLExecuteEnum.sqlexecDefault)
+            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & ActionsTable & "', N'U') IS NOT NULL DROP TABLE " & ActionsTable, SQLExecuteEnum.saExecNoLogs)
             On Error GoTo Err1
-            mSAFConnect.ExecuteSQL("CREATE TABLE " & ActionsTable & " (IDCRCapitalAssets int, ID int, RateID int)", SQLExecuteEnum.sqlexecDefault)
+            mSAFConnect.ExecuteSQL("CREATE TABLE " & ActionsTable & " (IDCRCapitalAssets int, ID int, RateID int)", SQLExecuteEnum.saExecNoLogs)
             ' Per asset, ID is the highest receipt or movement row ID on the CPMovementTable
             ' DocDate, and that row later supplies the opening row's reference IDs. RateID is the
             ' highest receipt, movement or rebuilding row ID on RateDate, and that row supplies
             ' the opening rate. A null DocDate matches nothing in the equality join, so such
             ' assets drop out here and in the balance table.
-            mSAFConnect.ExecuteSQL("INSERT INTO " & ActionsTable & "(IDCRCapitalAssets, ID, RateID) " & vbCrLf & "SELECT A.IDCRCapitalAssets, Max(A.ID), Max(R.ID) " & vbCrLf & "FROM (CADocRow A INNER JOIN " & CPMovementTable & " X ON A.DocDate = X.DocDate)  inner join (select cx.docdate, cx.id, cx.IDCRCapitalAssets from cadocrow cx inner join " & CPMovementTable & " y on y.ratedate=cx.docdate WHERE cx.DocName IN ('CDReceipts', 'CDMovement', 'CDRebuilding') and cx.IDCRCapitalAssets = y.IDCRCapitalAssets ) R on R.docdate=X.ratedate " & vbCrLf & "WHERE A.DocName IN ('CDReceipts', 'CDMovement') AND A.IDCRCapitalAssets = X.IDCRCapitalAssets and A.IDCRCapitalAssets = R.IDCRCapitalAssets " & vbCrLf & "GROUP BY A.IDCRCapitalAssets", SQLExecuteEnum.sqlexecDefault)
+            mSAFConnect.ExecuteSQL("INSERT INTO " & ActionsTable & "(IDCRCapitalAssets, ID, RateID) " & vbCrLf & "SELECT A.IDCRCapitalAssets, Max(A.ID), Max(R.ID) " & vbCrLf & "FROM (CADocRow A INNER JOIN " & CPMovementTable & " X ON A.DocDate = X.DocDate)  inner join (select cx.docdate, cx.id, cx.IDCRCapitalAssets from cadocrow cx inner join " & CPMovementTable & " y on y.ratedate=cx.docdate WHERE cx.DocName IN ('CDReceipts', 'CDMovement', 'CDRebuilding') and cx.IDCRCapitalAssets = y.IDCRCapitalAssets ) R on R.docdate=X.ratedate " & vbCrLf & "WHERE A.DocName IN ('CDReceipts', 'CDMovement') AND A.IDCRCapitalAssets = X.IDCRCapitalAssets and A.IDCRCapitalAssets = R.IDCRCapitalAssets " & vbCrLf & "GROUP BY A.IDCRCapitalAssets", SQLExecuteEnum.saExecNoLogs)
             mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & ActionsTable & " (IDCRCapitalAssets)", SQLExecuteEnum.sqlexecIndex)
             mSAFConnect.ExecuteSQL("CREATE INDEX ID ON " & ActionsTable & " (ID)", SQLExecuteEnum.sqlexecIndex)
 
@@ -437,7 +437,7 @@ Public Class CDAmortizing
                 "SELECT R.*, R.DocName AS DName, R.DepreciationRate AS DRate, 0, 0, 0, 0, 0  FROM CADocRow R " & _
                 " WHERE R.DocDate >= " & SQLDate(PrevDocDate, False, False) & _
                 " AND R.DocDate <= " & SQLDate(DocDate, False, False) & ") Y" & _
-                " ORDER BY Y.IDCRCapitalAssets, Y.DocDate, Y.ID", "", "", "", SAFRecordSetType.saftypeDefault1)
+                " ORDER BY Y.IDCRCapitalAssets, Y.DocDate, Y.ID", "", "", "", SAFRecordSetType.saRecOpenForwardOnly)
 
         End If
 
@@ -730,7 +730,7 @@ Public Class CDAmortizing
                                 CNullStr(CurIDGBRegister2(5)) & "," & CNullStr(CurIDGBRegister1(5)) & "," & _
                                 CNullStr(CurIDUnit) & "," & _
                                 CNullStr(CurIDArticle2) & "," & CNullStr(CurIDArticle1) & "," & CNullStr(CurIDPartner) & "," & _
-                                CNullStr(CurIDBRAccount) & ")", SQLExecuteEnum.sqlexecDefault)
+                                CNullStr(CurIDBRAccount) & ")", SQLExecuteEnum.saExecNoLogs)
 
                             ' Reset so that a later month that makes no charge cannot meet the
                             ' insert condition with this month's amount.
@@ -827,10 +827,10 @@ Public Class CDAmortizing
 Err1:
         On Error Resume Next
         If Trim(CPMovementTable) <> "" Then
-            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & CPMovementTable & "', N'U') IS NOT NULL DROP TABLE " & CPMovementTable, SQLExecuteEnum.sqlexecDefault)
+            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & CPMovementTable & "', N'U') IS NOT NULL DROP TABLE " & CPMovementTable, SQLExecuteEnum.saExecNoLogs)
         End If
         If Trim(ActionsTable) <> "" Then
-            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & ActionsTable & "', N'U') IS NOT NULL DROP TABLE " & ActionsTable, SQLExecuteEnum.sqlexecDefault)
+            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & ActionsTable & "', N'U') IS NOT NULL DROP TABLE " & ActionsTable, SQLExecuteEnum.saExecNoLogs)
         End If
 
         CADocument = Nothing

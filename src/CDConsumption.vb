@@ -43,7 +43,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
         If mData.Field("ISCertified") Then
             Err.Clear()
             Err.Source = "SAFServer"
-            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.la_BGR, SAFLanguageEnum.la_ENG)
+            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             Err.Raise(vbObjectError + 612)
         End If
 
@@ -63,7 +63,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
             lrs = Nothing
             Err.Clear()
             Err.Source = "SAFServer"
-            Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.la_BGR, SAFLanguageEnum.la_ENG) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.la_BGR, SAFLanguageEnum.la_ENG)
+            Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             Err.Raise(vbObjectError + 525)
         End If
         lrs = Nothing
@@ -185,10 +185,10 @@ Imports Mellaria.SAF.SAFTypeLibNET
             If Not lrs.EOF Then
                 ' A certified linked document is never recreated; the user only gets a warning.
                 If lrs.Field("ISCertified") Then
-                    lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_NoRecreate_IsCertified", SAFLanguageEnum.la_BGR, SAFLanguageEnum.la_ENG), SAFMsgBoxStyle.la_OKOnly + SAFMsgBoxStyle.la_Exclamation)
+                    lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_NoRecreate_IsCertified", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault), SAFMsgBoxStyle.la_OKOnly + SAFMsgBoxStyle.la_Exclamation)
                 ElseIf CStr(mSAFConnect.GetUserOption(mSAFConnect.UserID, "CDConsumption", "AskDocRel")) = "" Then
                     ' The default button is No, so pressing Enter leaves the invoice as it is.
-                    If lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_RecreateInvoice", SAFLanguageEnum.la_BGR, SAFLanguageEnum.la_ENG), SAFMsgBoxStyle.la_YesNo + SAFMsgBoxStyle.la_Question + SAFMsgBoxStyle.la_DefaultButton2) = SAFMsgBoxResult.la_Yes Then
+                    If lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_RecreateInvoice", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault), SAFMsgBoxStyle.la_YesNo + SAFMsgBoxStyle.la_Question + SAFMsgBoxStyle.la_DefaultButton2) = SAFMsgBoxResult.la_Yes Then
                         ' NoUI is set in the same params before creation, so CreateDocument runs
                         ' without UI. The key stays set in the caller's params afterwards.
                         SAF.ServFunctions.SAFServFunctions.ParamsValue(pParams, "NoUI") = True

@@ -46,7 +46,7 @@ Public Class CDMovement
             ' Err.Clear resets the number, source and description left from earlier errors. Source
             ' and Description are then set on Err, so that Raise, called with only a number, takes
             ' them from the Err object.
-            Err.Clear() : Err.Source = "SAFServer" : Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lanBulg, SAFLanguageEnum.lanEng)
+            Err.Clear() : Err.Source = "SAFServer" : Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             ' Raising here aborts the delete. ISAFObject_Delete calls OnDelete before
             ' mData.Delete, so the record is never removed when either check fails.
             Err.Raise(vbObjectError + 612)
@@ -65,7 +65,7 @@ Public Class CDMovement
         lRS = mSAFConnect.Parent.InitObject("SELECT TOP 1 A.ID FROM CADocRow A WHERE A.IDCADocument=" & CStr(CInt(mData.Field("ID"))) & " AND (EXISTS(SELECT * FROM CADocRow X WHERE A.IDCRCapitalAssets=X.IDCRCapitalAssets AND (X.DocDate>A.DocDate OR (X.ID>A.ID AND X.DocDate=A.DocDate))) OR EXISTS(SELECT * FROM CDAmortizing X WHERE X.DocDate>=A.DocDate))", , , , 3)
         If Not lRS.EOF Then
             lRS = Nothing
-            Err.Clear() : Err.Source = "SAFServer" : Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lanBulg, SAFLanguageEnum.lanEng) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lanBulg, SAFLanguageEnum.lanEng)
+            Err.Clear() : Err.Source = "SAFServer" : Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             ' The message joins two translated texts with a space, the second naming CADocRow as
             ' the kind of linked record.
             Err.Raise(vbObjectError + 525)

@@ -51,7 +51,7 @@ Public Class CDReceipts
             ' Description from the values set on Err just before it.
             Err.Clear()
             Err.Source = "SAFServer"
-            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.OriginLanguage, SAFLanguageEnum.SessionLanguage)
+            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
 
             Err.Raise(vbObjectError + 612)
         End If
@@ -76,8 +76,8 @@ Public Class CDReceipts
             Err.Source = "SAFServer"
             ' The message is two translated texts joined by a space: the general linked-document
             ' message, then the translated name of the CADocRow type.
-            Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.OriginLanguage, SAFLanguageEnum.SessionLanguage) & " " & _
-                    mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.OriginLanguage, SAFLanguageEnum.SessionLanguage)
+            Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & _
+                    mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
 
             Err.Raise(vbObjectError + 525)
         End If
@@ -211,12 +211,12 @@ Public Class CDReceipts
                 ' A certified next document is never recreated. The user only gets an exclamation
                 ' message.
                 If lData1.Field("ISCertified") Then
-                    lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_NoRecreate_IsCertified", SAFLanguageEnum.OriginLanguage, SAFLanguageEnum.SessionLanguage), SAFMsgBoxStyle.Exclamation)
+                    lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_NoRecreate_IsCertified", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault), SAFMsgBoxStyle.Exclamation)
                 Else
                     ' An empty AskDocRel option means ask every time. The default button is No, so
                     ' pressing Enter does not regenerate.
                     If CStr(mSAFConnect.GetUserOption(mSAFConnect.UserID, "CDReceipts", "AskDocRel")) = "" Then
-                        If lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_RecreateInvoice", SAFLanguageEnum.OriginLanguage, SAFLanguageEnum.SessionLanguage), SAFMsgBoxStyle.YesNo + SAFMsgBoxStyle.Question + SAFMsgBoxStyle.DefaultButton2) = SAFMsgBoxResult.SAFMsgYes Then
+                        If lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_RecreateInvoice", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault), SAFMsgBoxStyle.YesNo + SAFMsgBoxStyle.Question + SAFMsgBoxStyle.DefaultButton2) = SAFMsgBoxResult.SAFMsgYes Then
                             ' NoUI is set on the caller's pParams and stays set after
                             ' CreatePDInvoice returns.
                             ParamsValue(pParams, "NoUI") = True

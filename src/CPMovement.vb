@@ -42,7 +42,7 @@ Public Class CPMovement
         If pParams.Exists("CallBack") Then SAFCallBack = CType(ParamsValue(pParams, "CallBack"), ISAFCallback)
         If Not SAFCallBack Is Nothing Then
 
-            Call SAFCallBack.Notify(1001, enuSAFNotifies.SAFNotifyProgress, "", 4)
+            Call SAFCallBack.Notify(1001, NOTIFY_BEGIN, "", 4)
         End If
         Dim selISAFObject As ISAFObject
         Dim strFilter As String
@@ -326,7 +326,7 @@ ErrorHandler:
         ' apart from success.
         If Not SAFCallBack Is Nothing Then
             If Not Completed Then
-                Call SAFCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_ReportError", SAFLanguageEnum.SAFLanguageDB, SAFLanguageEnum.SAFLanguageFormatBase), SAFMsgBoxStyle.SAFExclamation, "", "", 0)
+                Call SAFCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_ReportError", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault), SAFMsgBoxStyle.SAFExclamation, "", "", 0)
 
             End If
             Call SAFCallBack.Notify(1001, enuSAFNotifies.SAFNotifyEndOfTask, "", Nothing)

@@ -30,7 +30,7 @@ Implements ISAFObject
       ' Code must be neither DBNull nor empty. The message joins the translated field name and the
       ' translated error text with no separator.
       If IsDBNull(mData.Field("Code")) OrElse CStr(mData.Field("Code")) = "" Then
-        mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.LANG_CurrentInterface) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.LANG_CurrentInterface)
+        mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.lUser) & mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.lUser)
         Return False
       End If
 

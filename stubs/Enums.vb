@@ -248,7 +248,6 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         SAFForwardOnly = 3
         SAFRSStatic = 3
         saftypeDefault = 3
-        saftypeDefault1 = 4
         saRecOpenForwardOnly = 4
         Activate = 5
         [Create] = 6
@@ -258,21 +257,8 @@ Namespace Mellaria.SAF.SAFTypeLibNET
     End Enum
 
     Public Enum SAFLanguageEnum
-        BGR = 1
-        la_ENG = 1
-        lanEng = 1
         lDefault = 1
-        saflanEnglish = 1
-        SAFLanguageFormatBase = 1
-        SessionLanguage = 1
-        ENU = 2
-        la_BGR = 2
-        lanBulg = 2
-        LANG_CurrentInterface = 2
         lUser = 2
-        OriginLanguage = 2
-        saflanCurrent = 2
-        SAFLanguageDB = 2
     End Enum
 
     Public Enum SAFFindDirectionEnum
@@ -287,7 +273,6 @@ Namespace Mellaria.SAF.SAFTypeLibNET
     Public Enum SQLExecuteEnum
         sqlexecIndex = 0
         saExecNoLogs = 1
-        sqlexecDefault = 1
         la_ExecuteNoRecs = 2
         SQLNoRecords = 2
         la_ExecuteMacros = 3
@@ -323,7 +308,6 @@ Namespace Mellaria.SAF.SAFTypeLibNET
 
     Public Enum enuSAFNotifies
         notifyAddBarStripsCount = 1
-        SAFNotifyProgress = 1
         notifyInitDocProgress = 2
         SAFNotifyStatus = 2
         notifyDelBarStrip = 3
