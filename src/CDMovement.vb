@@ -62,7 +62,7 @@ Public Class CDMovement
         ' a match is tested. The ID passes through CInt before CStr, so the SQL receives a plain
         ' integer. An ID that does not convert to Integer raises a conversion error before the
         ' query runs.
-        lRS = mSAFConnect.Parent.InitObject("SELECT TOP 1 A.ID FROM CADocRow A WHERE A.IDCADocument=" & CStr(CInt(mData.Field("ID"))) & " AND (EXISTS(SELECT * FROM CADocRow X WHERE A.IDCRCapitalAssets=X.IDCRCapitalAssets AND (X.DocDate>A.DocDate OR (X.ID>A.ID AND X.DocDate=A.DocDate))) OR EXISTS(SELECT * FROM CDAmortizing X WHERE X.DocDate>=A.DocDate))", , , , 3)
+        lRS = mSAFConnect.Parent.InitObject("SELECT TOP 1 A.ID FROM CADocRow A WHERE A.IDCADocument=" & CStr(CInt(mData.Field("ID"))) & " AND (EXISTS(SELECT * FROM CADocRow X WHERE A.IDCRCapitalAssets=X.IDCRCapitalAssets AND (X.DocDate>A.DocDate OR (X.ID>A.ID AND X.DocDate=A.DocDate))) OR EXISTS(SELECT * FROM CDAmortizing X WHERE X.DocDate>=A.DocDate))", , , ,SAFRecordSetType.SAFRSStatic)
         If Not lRS.EOF Then
             lRS = Nothing
             Err.Clear() : Err.Source = "SAFServer" : Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)

@@ -51,7 +51,7 @@ Public Class CDRebuilding
             ' this one.
             Err.Clear()
             Err.Source = "SAFServer"
-            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", 2, 1)
+            Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             ' The number becomes Err.Number for the caller; Source and Description must be set
             ' before this line, because Raise ends the procedure.
             Err.Raise(-2147220892)
@@ -76,7 +76,7 @@ Public Class CDRebuilding
             Err.Source = "SAFServer"
             ' The message is two translated texts joined by one space; the second names the object
             ' type that blocks the delete.
-            Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", 2, 1) & " " & mSAFConnect.Parent.Translate("CADocRow", 2, 1)
+            Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             ' Err.Raise propagates out of OnDelete into Delete, so mData.Delete is never reached.
             ' This number becomes the Err.Number seen by whoever called Delete.
             Err.Raise(-2147220979)
@@ -181,11 +181,11 @@ Public Class CDRebuilding
 
                 ' A certified follower is never recreated; the user is only told why.
                 If lRSet("ISCertified") Then
-                    Call lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_NoRecreate_IsCertified", 2, 1), SAFMsgBoxStyle.SAFOKOnly + SAFMsgBoxStyle.SAFExclamation)
+                    Call lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_NoRecreate_IsCertified", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault), SAFMsgBoxStyle.SAFOKOnly + SAFMsgBoxStyle.SAFExclamation)
 
                 ElseIf CStr(mSAFConnect.GetUserOption(mSAFConnect.UserID, "CDRebuilding", "AskDocRel", "", False)) = "" Then
                     ' Przed zapytaniem posprawdzamy ustawienia userow czy nie powtarzac zapytania
-                    If lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_RecreateInvoice", 2, 1), SAFMsgBoxStyle.SAFYesNo + SAFMsgBoxStyle.SAFQuestion + SAFMsgBoxStyle.SAFDefaultButton2) = SAFTypeLibNET.SAFMsgBoxResult.SAFYes Then
+                    If lCallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_RecreateInvoice", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault), SAFMsgBoxStyle.SAFYesNo + SAFMsgBoxStyle.SAFQuestion + SAFMsgBoxStyle.SAFDefaultButton2) = SAFTypeLibNET.SAFMsgBoxResult.SAFYes Then
                         ' Reached when the AskDocRel option is empty and the user answers Yes; the
                         ' dialog's default button is the second one, No. NoUI is written into the
                         ' same params object the caller passed, so it is still set there after

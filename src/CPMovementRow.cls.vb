@@ -51,12 +51,12 @@ Imports Mellaria.SAF.ServFunctions
             field = .newField()
             With field
                 .Name = "ID"
-                .FType = 4
-                ' ID is the only field with IndexType 2. Keep it consistent with the "Clustered"
+                .FType = SAFDataType.SAFInteger
+                ' ID is the only field with the primary index. Keep it consistent with the "Clustered"
                 ' and "Primary" entries in Attributes.
-                .Attributes(2) = True
-                .Attributes(3) = True
-                .IndexType = 2
+                .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .IndexType = IndexTypeEnum.SAFPrimary
             End With
             .Add(field)
             ' --- End code [ID] ---
@@ -64,8 +64,8 @@ Imports Mellaria.SAF.ServFunctions
             field = .newField()
             With field
                 .Name = "SYS_FLAGS"
-                .FType = 3
-                .Attributes(3) = True
+                .FType = SAFDataType.SAFFlags
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
             End With
             .Add(field)
             ' --- End code [SYS_FLAGS] ---
@@ -73,12 +73,12 @@ Imports Mellaria.SAF.ServFunctions
             field = .newField()
             With field
                 .Name = "IDCPMOVEMENT"
-                .FType = 4
-                .Attributes(3) = True
-                .Attributes(4) = True
-                ' IndexType 1 here corresponds to I_CPMovementRow_IDCPMOVEMENT in Attributes.
+                .FType = SAFDataType.SAFInteger
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
+                ' SAFNonUnique here corresponds to I_CPMovementRow_IDCPMOVEMENT in Attributes.
                 ' Renaming the field requires changing both.
-                .IndexType = 1
+                .IndexType = IndexTypeEnum.SAFNonUnique
             End With
             .Add(field)
             ' --- End code [IDCPMOVEMENT] ---
@@ -86,9 +86,9 @@ Imports Mellaria.SAF.ServFunctions
             field = .newField()
             With field
                 .Name = "IDCADOCUMENT"
-                .FType = 4
-                .Attributes(3) = True
-                .Attributes(4) = True
+                .FType = SAFDataType.SAFInteger
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
             End With
             .Add(field)
             ' --- End code [IDCADOCUMENT] ---
@@ -96,10 +96,10 @@ Imports Mellaria.SAF.ServFunctions
             field = .newField()
             With field
                 .Name = "IDCADOCROW"
-                .FType = 4
-                .Attributes(3) = True
-                .Attributes(4) = True
-                .IndexType = 1
+                .FType = SAFDataType.SAFInteger
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
+                .IndexType = IndexTypeEnum.SAFNonUnique
             End With
             .Add(field)
             ' --- End code [IDCADOCROW] ---
@@ -107,10 +107,10 @@ Imports Mellaria.SAF.ServFunctions
             field = .newField()
             With field
                 .Name = "IDCRCAPITALASSETS"
-                .FType = 4
-                .Attributes(3) = True
-                .Attributes(4) = True
-                .IndexType = 1
+                .FType = SAFDataType.SAFInteger
+                .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
+                .Attributes(ISAFFieldAttributeEnum.SAFForeignKey) = True
+                .IndexType = IndexTypeEnum.SAFNonUnique
             End With
             .Add(field)
             ' --- End code [IDCRCAPITALASSETS] ---
@@ -120,10 +120,10 @@ Imports Mellaria.SAF.ServFunctions
             ' with this row's IDCPMOVEMENT, and it has to stay in step with LinkQuery.
             With field
                 .Name = "CPMOVEMENT"
-                .FType = 1000
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "CPMOVEMENT"
                 ' All four link fields use the same LinkAttributes value.
-                .LinkAttributes = 16384
+                .LinkAttributes = LinkAttributeEnum.safLinkNOUPDATE
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -137,9 +137,9 @@ Imports Mellaria.SAF.ServFunctions
             ' Unlike the other links, the accounting document is matched on its IDREF, not its ID.
             With field
                 .Name = "CADOCUMENT"
-                .FType = 1000
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "CADOCUMENT"
-                .LinkAttributes = 16384
+                .LinkAttributes = LinkAttributeEnum.safLinkNOUPDATE
                 .LinkQuery = "IDREF=<?>"
                 With .LinkProperty
                     .Name = "IDREF"
@@ -152,9 +152,9 @@ Imports Mellaria.SAF.ServFunctions
             field = .newField()
             With field
                 .Name = "CADOCROW"
-                .FType = 1000
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "CADOCROW"
-                .LinkAttributes = 16384
+                .LinkAttributes = LinkAttributeEnum.safLinkNOUPDATE
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -167,9 +167,9 @@ Imports Mellaria.SAF.ServFunctions
             field = .newField()
             With field
                 .Name = "CRCAPITALASSETS"
-                .FType = 1000
+                .FType = SAFDataType.SAFObject
                 .LinkObject = "CRCAPITALASSETS"
-                .LinkAttributes = 16384
+                .LinkAttributes = LinkAttributeEnum.safLinkNOUPDATE
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
@@ -315,9 +315,9 @@ Imports Mellaria.SAF.ServFunctions
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".") > 0 Then
-                ' Attribute 7 is raised on this object's engine before the linked object is
+                ' SAFObjectSplitFields is raised on this object's engine before the linked object is
                 ' written, and it stays set even if that write fails.
-                mData.Attributes(7) = True
+                mData.Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields) = True
                 Dim ptr As Integer = InStr(1, pIndex, ".")
                 ' The part before the dot must name a field holding an ISAFObject, such as one of
                 ' the four link fields. Otherwise CType throws InvalidCastException.
@@ -386,10 +386,10 @@ Imports Mellaria.SAF.ServFunctions
         Get
             'MERGE BEGIN
             ISAFObject_IsValid = mData.IsValid
-            ' Attributes(37) returns the text captured here. It changes only when a validity check
-            ' fails.
+            ' Attributes(SAFErrorDescription) returns the text captured here. It changes only when
+            ' a validity check fails.
             If Not ISAFObject_IsValid Then
-                mErrorDescription = mData.Attributes(37)
+                mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
             Else
                 If mData.EOF Then ISAFObject_IsValid = True
             End If
@@ -414,10 +414,10 @@ Imports Mellaria.SAF.ServFunctions
         Get
             Select Case index
                 ' The index list is rebuilt on every read and must match InitFields. ID has
-                ' IndexType 2 and is both clustered and primary. Each field with IndexType 1 gets
+                ' the primary index and is both clustered and primary. Each SAFNonUnique field gets
                 ' one named single-field index. IDCADOCUMENT has neither, so it appears in neither
                 ' place.
-                Case 55 '_clustered
+                Case ISAFObjectAttributeEnum.SafObjectClusteredDef
                     Dim key As ISAFParams
                     key = mSAFConnect.Parent.newISAFParams()
                     ParamsValue(key, "Clustered") = "ID"
@@ -426,12 +426,12 @@ Imports Mellaria.SAF.ServFunctions
                     ParamsValue(key, "I_CPMovementRow_IDCADOCROW", "Field_1") = "IDCADOCROW"
                     ParamsValue(key, "I_CPMovementRow_IDCRCAPITALASSETS", "Field_1") = "IDCRCAPITALASSETS"
                     ISAFObject_Attributes = key
-                Case 37 '_errordescription
+                Case ISAFObjectAttributeEnum.SAFErrorDescription
                     ISAFObject_Attributes = mErrorDescription
-                ' Attributes 3 and 6 are always False for this object. They never reach mData.
-                Case 3 'CN_ID_SYS_PACKAGE
+                ' These two are always False for this object. They never reach mData.
+                Case ISAFObjectAttributeEnum.safObjMASTERLOCK
                     ISAFObject_Attributes = False
-                Case 6 '_IsModified
+                Case ISAFObjectAttributeEnum.safObjMEMBERLOCK
                     ISAFObject_Attributes = False
                 Case Else
                     'MERGE BEGIN

@@ -288,7 +288,7 @@ Public Class CPReport
         Next
 
         'Remove current report rows
-        mSAFConnect.ExecuteSQL("DELETE FROM CPReportRow WHERE IDCPReport=" & ReportRS.Field("ID"), 0)
+        mSAFConnect.ExecuteSQL("DELETE FROM CPReportRow WHERE IDCPReport=" & ReportRS.Field("ID"), SQLExecuteEnum.sqlexecIndex)
 
         ' The report's existing rows were deleted just above, so a cancel from here on leaves the
         ' report empty.
@@ -330,8 +330,8 @@ Public Class CPReport
                                "GROUP BY R.IDCRCapitalAssets",
                                SQLExecuteEnum.saExecNoLogs)
         ' The next statement joins on these two columns.
-        mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & tmpCPReport3 & " (IDCRCapitalAssets)", 0)
-        mSAFConnect.ExecuteSQL("CREATE INDEX DocDate ON " & tmpCPReport3 & " (DocDate)", 0)
+        mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & tmpCPReport3 & " (IDCRCapitalAssets)", SQLExecuteEnum.sqlexecIndex)
+        mSAFConnect.ExecuteSQL("CREATE INDEX DocDate ON " & tmpCPReport3 & " (DocDate)", SQLExecuteEnum.sqlexecIndex)
 
         If Callback IsNot Nothing Then
             If Not Callback.Notify(1001, NOTIFY_PROGRESS, "", Nothing) Then
@@ -360,8 +360,8 @@ Public Class CPReport
                                vbTab & "and A.IDCRCapitalAssets = R.IDCRCapitalAssets " & vbCrLf &
                                "GROUP BY A.IDCRCapitalAssets",
                                SQLExecuteEnum.saExecNoLogs)
-        mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & tmpCPReport4 & " (IDCRCapitalAssets)", 0)
-        mSAFConnect.ExecuteSQL("CREATE INDEX ID ON " & tmpCPReport4 & " (ID)", 0)
+        mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & tmpCPReport4 & " (IDCRCapitalAssets)", SQLExecuteEnum.sqlexecIndex)
+        mSAFConnect.ExecuteSQL("CREATE INDEX ID ON " & tmpCPReport4 & " (ID)", SQLExecuteEnum.sqlexecIndex)
 
         If Callback IsNot Nothing Then
             If Not Callback.Notify(1001, NOTIFY_PROGRESS, "", Nothing) Then
@@ -376,8 +376,8 @@ Public Class CPReport
                                "SELECT R.ID, R.IDCRCapitalAssets, X.RateID " & vbCrLf &
                                "FROM CADocRow R, CADocument D, " & tmpCPReport4 & " X " & vbCrLf &
                                "WHERE D.ID = R.IDCADocument AND R.ID = X.ID " & DateFilter & ReceiverFilter, SQLExecuteEnum.saExecNoLogs)
-        mSAFConnect.ExecuteSQL("CREATE INDEX IDCADocRow ON " & tmpCPReport1 & " (IDCADocRow)", 0)
-        mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & tmpCPReport1 & " (IDCRCapitalAssets)", 0)
+        mSAFConnect.ExecuteSQL("CREATE INDEX IDCADocRow ON " & tmpCPReport1 & " (IDCADocRow)", SQLExecuteEnum.sqlexecIndex)
+        mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & tmpCPReport1 & " (IDCRCapitalAssets)", SQLExecuteEnum.sqlexecIndex)
 
         If Callback IsNot Nothing Then
             If Not Callback.Notify(1001, NOTIFY_PROGRESS, "", Nothing) Then
@@ -394,7 +394,7 @@ Public Class CPReport
         mSAFConnect.ExecuteSQL("CREATE TABLE " & tmpCPReport2 & " (DocName nvarchar(20), IDCADocRow int, IDCRCapitalAssets int, DepreciationRate decimal(19,5), BaseQuantity decimal(19,5), BasicCost money," &
                 " BasicCostRef money, DepreciatedCost money, DepreciatedCostRef money, AmortDate datetime)", SQLExecuteEnum.saExecNoLogs)
 
-        mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & tmpCPReport2 & " (IDCRCapitalAssets)", 0)
+        mSAFConnect.ExecuteSQL("CREATE INDEX IDCRCapitalAssets ON " & tmpCPReport2 & " (IDCRCapitalAssets)", SQLExecuteEnum.sqlexecIndex)
 
         R_LValue = Nothing
 
@@ -443,7 +443,7 @@ Public Class CPReport
             End If
             ' The work tables are rebuilt from rows dated before FromDate only. ID and RateID then
             ' describe each asset's state when the replay starts.
-            mSAFConnect.ExecuteSQL("DELETE FROM " & tmpCPReport3, 0)
+            mSAFConnect.ExecuteSQL("DELETE FROM " & tmpCPReport3, SQLExecuteEnum.sqlexecIndex)
             mSAFConnect.ExecuteSQL("DELETE FROM " & tmpCPReport4, SQLExecuteEnum.saExecNoLogs)
 
             mSAFConnect.ExecuteSQL("INSERT INTO " & tmpCPReport3 & "(IDCRCapitalAssets, RateDate, DocDate) " & vbCrLf &
@@ -1676,7 +1676,7 @@ noMakeReport:
                 .Name = "SAFUSER"
                 .FType = SAFDataType.saFld_RECORD
                 .LinkObject = "SAFUSER"
-                .LinkAttributes = 16384
+                .LinkAttributes = LinkAttributeEnum.SafIsInternal
                 .LinkQuery = "ID=<?>"
                 With .LinkProperty
                     .Name = "ID"
