@@ -49,7 +49,7 @@ Public Module Program
                             Console.WriteLine("deleted")
                             Return 0
                         End If
-                        Console.WriteLine("refused: " & CStr(obj.Attributes(SAFDataObject.OaErrorText)))
+                        Console.WriteLine("refused: " & CStr(obj.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
                     Catch ex As Exception
                         Console.WriteLine("refused: " & ex.Message & " (" & Err().Number & ")")
                     End Try
@@ -85,7 +85,7 @@ Public Module Program
             obj.Field(kv.Key) = kv.Value
         Next
         If Not obj.IsValid OrElse Not obj.Update() Then
-            Console.WriteLine("refused: " & CStr(obj.Attributes(SAFDataObject.OaErrorText)))
+            Console.WriteLine("refused: " & CStr(obj.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
             Return 1
         End If
         Dim id = CInt(obj.Field("ID"))

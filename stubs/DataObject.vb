@@ -12,21 +12,6 @@ Namespace Mellaria.SAF.Host
     Public Class SAFDataObject
         Implements ISAFObject
 
-        ' The members the code pins or groups, under plain names.
-        Public Const FaNotNull As ISAFFieldAttributeEnum = 3
-        Public Const FaForeignKey As ISAFFieldAttributeEnum = 4
-        Public Const IxPrimary As IndexTypeEnum = 2
-        Public Const IxUnique As IndexTypeEnum = 3
-        Public Const LkMembers As LinkAttributeEnum = 1
-        Public Const LkPermanent As LinkAttributeEnum = 2
-        Public Const OaLinkedFields As ISAFObjectAttributeEnum = 7
-        Public Const OaErrorText As ISAFObjectAttributeEnum = 37
-        Public Const OaIndexDefinitions As ISAFObjectAttributeEnum = 55
-        Public Const OaBackLinks As ISAFObjectAttributeEnum = 56
-        Public Const OaIsNew As ISAFObjectAttributeEnum = 58
-        Public Const OaViewQuery As ISAFObjectAttributeEnum = 60
-        Public Const OaSelectTarget As ISAFObjectAttributeEnum = 61
-
         Private mConnect As SAFConnection
         Private mFields As New SAFFields
         Private mQuery As String = ""
@@ -119,7 +104,7 @@ Namespace Mellaria.SAF.Host
 
         Public Property Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
             Get
-                If index = OaIsNew Then Return mIsNew
+                If index = ISAFObjectAttributeEnum.SAFIsNew Then Return mIsNew
                 Return If(mAttributes.ContainsKey(index), mAttributes(index), Nothing)
             End Get
             Set(ByVal value As Object)
@@ -288,7 +273,7 @@ Namespace Mellaria.SAF.Host
                 If mEdit Is Nothing Then Return True
                 For Each f In mFields.Stored()
                     If DenyNull(f) AndAlso mEdit.ContainsKey(f.Name) AndAlso IsEmpty(mEdit(f.Name)) Then
-                        mAttributes(OaErrorText) = mConnect.Parent.Translate(f.Name, 2, 1) & mConnect.Parent.Translate("Err_MustHaveAValue", 2, 1)
+                        mAttributes(ISAFObjectAttributeEnum.SAFErrorDescription) = mConnect.Parent.Translate(f.Name, SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & mConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
                         Return False
                     End If
                 Next
@@ -297,7 +282,7 @@ Namespace Mellaria.SAF.Host
         End Property
 
         Friend Shared Function DenyNull(ByVal f As SAFField) As Boolean
-            Return CBool(f.Attributes(FaNotNull)) AndAlso Not CBool(f.Attributes(FaForeignKey))
+            Return CBool(f.Attributes(ISAFFieldAttributeEnum.SAFNotNull)) AndAlso Not CBool(f.Attributes(ISAFFieldAttributeEnum.SAFForeignKey))
         End Function
 
         Private Shared Function IsEmpty(ByVal value As Object) As Boolean
@@ -308,7 +293,7 @@ Namespace Mellaria.SAF.Host
         ''' one by ID; then rereads it. A refused statement answers False with its text.</summary>
         Public Function Update() As Boolean Implements ISAFObject.Update
             Try
-                If CBool(If(Attributes(OaLinkedFields), False)) Then
+                If CBool(If(Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields), False)) Then
                     For Each linkedObject In mLinks.Values
                         If Not linkedObject.Update() Then Return False
                     Next
@@ -338,7 +323,7 @@ Namespace Mellaria.SAF.Host
                 Reread(id)
                 Return True
             Catch ex As Npgsql.PostgresException
-                mAttributes(OaErrorText) = ex.MessageText
+                mAttributes(ISAFObjectAttributeEnum.SAFErrorDescription) = ex.MessageText
                 Return False
             End Try
         End Function
@@ -363,14 +348,14 @@ Namespace Mellaria.SAF.Host
         Private Shared Function ToDb(ByVal fld As SAFField, ByVal value As Object) As Object
             If value Is Nothing OrElse value Is DBNull.Value Then Return DBNull.Value
             If fld Is Nothing Then Return value
-            If CInt(fld.FType) = 8 OrElse CInt(fld.FType) = 9 Then Return CStr(value)
+            If fld.FType = SAFDataType.SAFString OrElse fld.FType = SAFDataType.SAFMemo Then Return CStr(value)
             If TypeOf value Is String AndAlso CStr(value) = "" Then Return DBNull.Value
-            Select Case CInt(fld.FType)
-                Case 3, 4 : Return CInt(value)
-                Case 5, 6, 13, 14 : Return CDec(value)
-                Case 7 : Return CDate(value)
-                Case 11 : Return CBool(value)
-                Case 72 : Return Guid.Parse(CStr(value))
+            Select Case fld.FType
+                Case SAFDataType.SAFFlags, SAFDataType.SAFInteger : Return CInt(value)
+                Case SAFDataType.SAFDouble, SAFDataType.SAFCurrency, SAFDataType.SAFPercent, SAFDataType.IT_NUMERIC : Return CDec(value)
+                Case SAFDataType.SAFDate : Return CDate(value)
+                Case SAFDataType.SAFBoolean : Return CBool(value)
+                Case SAFDataType.SAFGUID : Return Guid.Parse(CStr(value))
                 Case Else : Return CStr(value)
             End Select
         End Function
@@ -379,24 +364,24 @@ Namespace Mellaria.SAF.Host
             If EOF OrElse BOF Then Return False
             Dim id = Field("ID")
             Try
-                Dim backLinks = TryCast(If(Parent, Me).Attributes(OaBackLinks), Object(,))
+                Dim backLinks = TryCast(If(Parent, Me).Attributes(ISAFObjectAttributeEnum.SAFDependencies), Object(,))
                 If backLinks IsNot Nothing Then
                     For i = 0 To backLinks.GetUpperBound(0)
                         If CBool(backLinks(i, 2)) AndAlso ExistsTable(mConnect, CStr(backLinks(i, 0))) AndAlso
                            mConnect.Scalar("SELECT 1 FROM " & CStr(backLinks(i, 0)) & " WHERE " & CStr(backLinks(i, 1)) & " = $1 LIMIT 1", id) IsNot Nothing Then
-                            mAttributes(OaErrorText) = mConnect.Parent.Translate("Err_ExistsLinkedDoc", 2, 1) & " " & CStr(backLinks(i, 0))
+                            mAttributes(ISAFObjectAttributeEnum.SAFErrorDescription) = mConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & CStr(backLinks(i, 0))
                             Return False
                         End If
                     Next
                 End If
                 For Each f As SAFField In mFields
-                    If f.IsLink AndAlso (f.LinkAttributes And (LkMembers Or LkPermanent)) = (LkMembers Or LkPermanent) AndAlso ExistsTable(mConnect, f.LinkObject) Then
+                    If f.IsLink AndAlso (f.LinkAttributes And (LinkAttributeEnum.Members Or LinkAttributeEnum.PermanentLink)) = (LinkAttributeEnum.Members Or LinkAttributeEnum.PermanentLink) AndAlso ExistsTable(mConnect, f.LinkObject) Then
                         mConnect.Execute("DELETE FROM " & f.LinkObject & " WHERE " & f.LinkQuery.Replace("<?>", "$1"), Field(CStr(f.LinkProperty.Value)))
                     End If
                 Next
                 mConnect.Execute("DELETE FROM " & TableName & " WHERE ID = $1", id)
             Catch ex As Npgsql.PostgresException
-                mAttributes(OaErrorText) = ex.MessageText
+                mAttributes(ISAFObjectAttributeEnum.SAFErrorDescription) = ex.MessageText
                 Return False
             End Try
             mRows.Rows.RemoveAt(mPos)
@@ -419,13 +404,13 @@ Namespace Mellaria.SAF.Host
 
         Private ReadOnly Property ViewQuery As String
             Get
-                Return CStr(If(Attributes(OaViewQuery), ""))
+                Return CStr(If(Attributes(ISAFObjectAttributeEnum.SAFSelectQuery), ""))
             End Get
         End Property
 
         Private ReadOnly Property SelectTarget As String
             Get
-                Return CStr(If(Attributes(OaSelectTarget), ""))
+                Return CStr(If(Attributes(ISAFObjectAttributeEnum.SAFSelectTarget), ""))
             End Get
         End Property
 
@@ -447,7 +432,7 @@ Namespace Mellaria.SAF.Host
             Dim have = Columns(table)
             Dim defs = fields.Where(Function(f) Not have.Contains(f.Name.ToLowerInvariant())).Select(Function(f) ColumnDefinition(f)).ToList()
             If have.Count = 0 Then
-                Dim key = fields.Find(Function(f) f.IndexType = IxPrimary)
+                Dim key = fields.Find(Function(f) f.IndexType = IndexTypeEnum.SAFPrimary)
                 If key IsNot Nothing Then defs.Add("PRIMARY KEY (" & key.Name & ")")
                 mConnect.Execute("CREATE TABLE " & table & " (" & String.Join(", ", defs) & ")")
             ElseIf defs.Count > 0 Then
@@ -498,11 +483,11 @@ Namespace Mellaria.SAF.Host
             Dim def = f.Name & " " & ColumnType(f)
             If DenyNull(f) Then
                 Dim fill As String
-                Select Case CInt(f.FType)
-                    Case 7 : fill = "now()"
-                    Case 11 : fill = "false"
-                    Case 72 : fill = "gen_random_uuid()"
-                    Case 8, 9 : fill = "''"
+                Select Case f.FType
+                    Case SAFDataType.SAFDate : fill = "now()"
+                    Case SAFDataType.SAFBoolean : fill = "false"
+                    Case SAFDataType.SAFGUID : fill = "gen_random_uuid()"
+                    Case SAFDataType.SAFString, SAFDataType.SAFMemo : fill = "''"
                     Case Else : fill = If(f.Name.Equals("ID", StringComparison.OrdinalIgnoreCase), "nextval('saf_id_seq')", "0")
                 End Select
                 def &= " NOT NULL DEFAULT " & fill
@@ -511,16 +496,16 @@ Namespace Mellaria.SAF.Host
         End Function
 
         Private Shared Function ColumnType(ByVal f As SAFField) As String
-            Select Case CInt(f.FType)
-                Case 3, 4 : Return "integer"
-                Case 5 : Return "numeric(19,6)"
-                Case 6 : Return "numeric(19,4)"
-                Case 13 : Return "numeric(19,4)"
-                Case 14 : Return "numeric(19,5)"
-                Case 7 : Return "timestamp"
-                Case 11 : Return "boolean"
-                Case 72 : Return "uuid"
-                Case 8 : Return If(f.Size > 0, "varchar(" & f.Size & ")", "text")
+            Select Case f.FType
+                Case SAFDataType.SAFFlags, SAFDataType.SAFInteger : Return "integer"
+                Case SAFDataType.SAFDouble : Return "numeric(19,6)"
+                Case SAFDataType.SAFCurrency : Return "numeric(19,4)"
+                Case SAFDataType.SAFPercent : Return "numeric(19,4)"
+                Case SAFDataType.IT_NUMERIC : Return "numeric(19,5)"
+                Case SAFDataType.SAFDate : Return "timestamp"
+                Case SAFDataType.SAFBoolean : Return "boolean"
+                Case SAFDataType.SAFGUID : Return "uuid"
+                Case SAFDataType.SAFString : Return If(f.Size > 0, "varchar(" & f.Size & ")", "text")
                 Case Else : Return "text"
             End Select
         End Function

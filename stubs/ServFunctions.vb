@@ -103,14 +103,14 @@ Namespace Mellaria.SAF.ServFunctions
 
         Public Function CheckUniqueFields(ByVal obj As ISAFObject) As String
             Dim connect = DirectCast(obj.SAFConnect, SAFConnection)
-            Dim defs = DirectCast(obj.Parent.Attributes(SAFDataObject.OaIndexDefinitions), SAFParams)
+            Dim defs = DirectCast(obj.Parent.Attributes(ISAFObjectAttributeEnum.SafObjectClusteredDef), SAFParams)
             For Each def As SAFParams In defs
                 If Not CBool(If(ParamsValue(def, "Unique"), False)) Then Continue For
                 Dim names = def.Children.Where(Function(c) c.Name.StartsWith("Field_", StringComparison.OrdinalIgnoreCase)).Select(Function(c) CStr(c.Value)).ToList()
                 Dim values = names.Select(Function(n) obj.Field(n)).Append(If(obj.Field("ID"), 0)).ToArray()
                 Dim where = String.Join(" AND ", names.Select(Function(n, i) n & " = $" & (i + 1)))
                 If connect.Scalar("SELECT 1 FROM " & obj.Parent.SAFType & " WHERE " & where & " AND ID <> $" & values.Length & " LIMIT 1", values) IsNot Nothing Then
-                    Return connect.Parent.Translate("Err_NotUnique", 2, 1) & ": " & String.Join(", ", names)
+                    Return connect.Parent.Translate("Err_NotUnique", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & ": " & String.Join(", ", names)
                 End If
             Next
             Return ""
@@ -118,7 +118,7 @@ Namespace Mellaria.SAF.ServFunctions
 
         Public Function CheckIDFields(ByVal obj As ISAFObject) As Boolean
             For Each f As SAFField In obj.Fields
-                If CBool(f.Attributes(SAFDataObject.FaForeignKey)) AndAlso Not f.IsLink Then
+                If CBool(f.Attributes(ISAFFieldAttributeEnum.SAFForeignKey)) AndAlso Not f.IsLink Then
                     Dim v = obj.Field(f.Name)
                     If v IsNot Nothing AndAlso (CStr(v).Trim() = "" OrElse (IsNumeric(v) AndAlso CDbl(v) = 0)) Then obj.Field(f.Name) = Nothing
                 End If
@@ -183,7 +183,7 @@ Namespace Mellaria.SAF.ServFunctions
             If id = target Then Return True
             Try
                 If connect.Scalar("SELECT 1 FROM " & obj.Parent.SAFType & " WHERE ID = $1", target) Is Nothing Then Return False
-                Dim backLinks = DirectCast(obj.Parent.Attributes(SAFDataObject.OaBackLinks), Object(,))
+                Dim backLinks = DirectCast(obj.Parent.Attributes(ISAFObjectAttributeEnum.SAFDependencies), Object(,))
                 For i = 0 To backLinks.GetUpperBound(0)
                     If ExistsTable(connect, CStr(backLinks(i, 0))) Then
                         connect.Execute("UPDATE " & CStr(backLinks(i, 0)) & " SET " & CStr(backLinks(i, 1)) & " = $1 WHERE " & CStr(backLinks(i, 1)) & " = $2", target, id)

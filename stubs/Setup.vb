@@ -22,7 +22,7 @@ Namespace Mellaria.SAF.Host
             Dim server = DirectCast(connect.Parent, SAFServer)
             Dim objects = server.ClassNames().Select(Function(n) server.NewObject(n)).ToList()
             ' A view with a select target is the base of the other views: it goes first.
-            objects = objects.OrderBy(Function(o) CStr(o.Attributes(SAFDataObject.OaSelectTarget)) = "").ToList()
+            objects = objects.OrderBy(Function(o) CStr(o.Attributes(ISAFObjectAttributeEnum.SAFSelectTarget)) = "").ToList()
             StructureUpdate(connect, objects, "Update_Table")
             connect.Execute(parts(1))
             StructureUpdate(connect, objects, "Update_View")

@@ -27,7 +27,7 @@ Public Class RegisterTests
             obj.AddNew()
             obj.Field("Code") = ""
             Assert.False(obj.IsValid)
-            Assert.Equal("CodeErr_MustHaveAValue", CStr(obj.Attributes(SAFDataObject.OaErrorText)))
+            Assert.Equal("CodeErr_MustHaveAValue", CStr(obj.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
         End Using
     End Sub
 
@@ -42,7 +42,7 @@ Public Class RegisterTests
             obj.Field("Code") = "A1"
             Assert.True(obj.IsValid)
             Assert.False(obj.Update())
-            Assert.Equal("Err_NotUnique: CODE", CStr(obj.Attributes(SAFDataObject.OaErrorText)))
+            Assert.Equal("Err_NotUnique: CODE", CStr(obj.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)))
             Assert.Equal(1L, CLng(Db.Value(connect, "SELECT count(*) FROM " & type)))
         End Using
     End Sub
