@@ -38,7 +38,7 @@ Namespace Mellaria.SAF.Host
             End Get
         End Property
 
-        ''' <summary>Read by cpreport to choose its UPDATE form; 2 is the joined form ToPostgres rewrites.</summary>
+        ''' <summary>Read by CPReport to choose its UPDATE form; 2 is the joined form ToPostgres rewrites.</summary>
         Public ReadOnly Property DBType As Integer Implements ISAFConnect.DBType
             Get
                 Return 2

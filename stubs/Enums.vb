@@ -322,7 +322,7 @@ Namespace Mellaria.SAF.SAFTypeLibNET
         aUpdate = 4
     End Enum
 
-    ''' <summary>The bare constants CDMovement.vb and cpreport.vb use unqualified.</summary>
+    ''' <summary>The bare constants CDMovement.vb and CPReport.vb use unqualified.</summary>
     Public Module SAFConstants
         Public Const SAFDT_LONG As SAFDataType = 4
         Public Const SAFDT_STRING As SAFDataType = 8
