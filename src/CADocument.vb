@@ -1938,47 +1938,47 @@ Public Class CADocument
 					' The bounds are inclusive, so this array has 38 rows (0 to 37) and 3 columns.
 					' Each row holds a table name, the column in that table that refers to this
 					' document, and a Boolean. Adding a row means raising the first bound.
-					Dim x(37, 2) As Object
+					Dim vDependencies(37, 2) As Object
 
-					x(0, 0) = "CADocRow" : x(0, 1) = "IDCADOCUMENT" : x(0, 2) = False
-					x(1, 0) = "GDPromptDate" : x(1, 1) = "IDCADOCUMENT" : x(1, 2) = False
-					x(2, 0) = "CPMovementRow" : x(2, 1) = "IDCADOCUMENT" : x(2, 2) = False
-					x(3, 0) = "VDVoucherRow" : x(3, 1) = "IDSOURCEDOC" : x(3, 2) = True
-					x(4, 0) = "GRComment" : x(4, 1) = "IDGDOCUMENT" : x(4, 2) = False
-					x(5, 0) = "GDocRel" : x(5, 1) = "IDPREVDOC" : x(5, 2) = False
-					x(6, 0) = "GDocRel" : x(6, 1) = "IDNEXTDOC" : x(6, 2) = False
-					x(7, 0) = "GDTax" : x(7, 1) = "IDGDOCUMENT" : x(7, 2) = False
-					x(8, 0) = "BBooking" : x(8, 1) = "IDDOC" : x(8, 2) = False
-					x(9, 0) = "BDBookingO" : x(9, 1) = "IDSOURCEDOC" : x(9, 2) = True
-					x(10, 0) = "BTBooking" : x(10, 1) = "IDDOC" : x(10, 2) = False
-					x(11, 0) = "BPBookingRow" : x(11, 1) = "IDDOC" : x(11, 2) = False
-					x(12, 0) = "BPDaybookRow" : x(12, 1) = "IDGDOCUMENT" : x(12, 2) = False
-					x(13, 0) = "VPBalanceVoucher" : x(13, 1) = "IDGDOCUMENT" : x(13, 2) = False
-					x(14, 0) = "VPBalanceDoc" : x(14, 1) = "IDGDOCUMENT" : x(14, 2) = False
-					x(15, 0) = "VPIBalanceRow" : x(15, 1) = "IDGDOCUMENT" : x(15, 2) = False
-					x(16, 0) = "VPIBalanceDoc" : x(16, 1) = "IDGDOCUMENT" : x(16, 2) = False
-					x(17, 0) = "VPIBalanceDoc" : x(17, 1) = "IDSOURCEDOC" : x(17, 2) = False
-					x(18, 0) = "VPIBalanceDoc" : x(18, 1) = "IDSDINVOICE" : x(18, 2) = False
-					x(19, 0) = "VPIMadeOutVoucher" : x(19, 1) = "IDGDOCUMENT" : x(19, 2) = False
-					x(20, 0) = "VPIMadeOutDoc" : x(20, 1) = "IDGDOCUMENT" : x(20, 2) = False
-					x(21, 0) = "VPIMadeOutPenalty" : x(21, 1) = "IDGDOCUMENT" : x(21, 2) = False
-					x(22, 0) = "VPFlowRow" : x(22, 1) = "IDGDOCUMENT" : x(22, 2) = False
-					x(23, 0) = "VPFlowDoc" : x(23, 1) = "IDGDOCUMENT" : x(23, 2) = False
-					x(24, 0) = "VPSettlVoucher" : x(24, 1) = "IDGDOCUMENT" : x(24, 2) = False
-					x(25, 0) = "VPSettlDoc" : x(25, 1) = "IDGDOCUMENT" : x(25, 2) = False
-					x(26, 0) = "SAFBTransaction" : x(26, 1) = "IDSOURCEDOC" : x(26, 2) = False
-					x(27, 0) = "SAFBTransaction" : x(27, 1) = "IDGDOCUMENT" : x(27, 2) = False
-					x(28, 0) = "VPTelebankRow" : x(28, 1) = "IDGDOCUMENT" : x(28, 2) = False
-					x(29, 0) = "DOPosition" : x(29, 1) = "IDGDOCUMENT" : x(29, 2) = True
-					x(30, 0) = "DDStoreDRow" : x(30, 1) = "IDGDOCUMENT" : x(30, 2) = False
-					x(31, 0) = "DDStoreDRow" : x(31, 1) = "IDDOC" : x(31, 2) = False
-					x(32, 0) = "SAFNoteRow" : x(32, 1) = "IDGDOCUMENT" : x(32, 2) = False
-					x(33, 0) = "SAFNote" : x(33, 1) = "IDGDOCUMENT" : x(33, 2) = False
-					x(34, 0) = "GDDraft" : x(34, 1) = "IDCREATEDDOC1" : x(34, 2) = False
-					x(35, 0) = "GDDraft" : x(35, 1) = "IDCREATEDDOC2" : x(35, 2) = False
-					x(36, 0) = "BPGLedgerRow" : x(36, 1) = "IDGDOCUMENT" : x(36, 2) = False
-                    x(37, 0) = "VPIKMDInf" : x(37, 1) = "IDGDOCUMENT" : x(37, 2) = False
-                    Return x
+					vDependencies(0, 0) = "CADocRow" : vDependencies(0, 1) = "IDCADOCUMENT" : vDependencies(0, 2) = False
+					vDependencies(1, 0) = "GDPromptDate" : vDependencies(1, 1) = "IDCADOCUMENT" : vDependencies(1, 2) = False
+					vDependencies(2, 0) = "CPMovementRow" : vDependencies(2, 1) = "IDCADOCUMENT" : vDependencies(2, 2) = False
+					vDependencies(3, 0) = "VDVoucherRow" : vDependencies(3, 1) = "IDSOURCEDOC" : vDependencies(3, 2) = True
+					vDependencies(4, 0) = "GRComment" : vDependencies(4, 1) = "IDGDOCUMENT" : vDependencies(4, 2) = False
+					vDependencies(5, 0) = "GDocRel" : vDependencies(5, 1) = "IDPREVDOC" : vDependencies(5, 2) = False
+					vDependencies(6, 0) = "GDocRel" : vDependencies(6, 1) = "IDNEXTDOC" : vDependencies(6, 2) = False
+					vDependencies(7, 0) = "GDTax" : vDependencies(7, 1) = "IDGDOCUMENT" : vDependencies(7, 2) = False
+					vDependencies(8, 0) = "BBooking" : vDependencies(8, 1) = "IDDOC" : vDependencies(8, 2) = False
+					vDependencies(9, 0) = "BDBookingO" : vDependencies(9, 1) = "IDSOURCEDOC" : vDependencies(9, 2) = True
+					vDependencies(10, 0) = "BTBooking" : vDependencies(10, 1) = "IDDOC" : vDependencies(10, 2) = False
+					vDependencies(11, 0) = "BPBookingRow" : vDependencies(11, 1) = "IDDOC" : vDependencies(11, 2) = False
+					vDependencies(12, 0) = "BPDaybookRow" : vDependencies(12, 1) = "IDGDOCUMENT" : vDependencies(12, 2) = False
+					vDependencies(13, 0) = "VPBalanceVoucher" : vDependencies(13, 1) = "IDGDOCUMENT" : vDependencies(13, 2) = False
+					vDependencies(14, 0) = "VPBalanceDoc" : vDependencies(14, 1) = "IDGDOCUMENT" : vDependencies(14, 2) = False
+					vDependencies(15, 0) = "VPIBalanceRow" : vDependencies(15, 1) = "IDGDOCUMENT" : vDependencies(15, 2) = False
+					vDependencies(16, 0) = "VPIBalanceDoc" : vDependencies(16, 1) = "IDGDOCUMENT" : vDependencies(16, 2) = False
+					vDependencies(17, 0) = "VPIBalanceDoc" : vDependencies(17, 1) = "IDSOURCEDOC" : vDependencies(17, 2) = False
+					vDependencies(18, 0) = "VPIBalanceDoc" : vDependencies(18, 1) = "IDSDINVOICE" : vDependencies(18, 2) = False
+					vDependencies(19, 0) = "VPIMadeOutVoucher" : vDependencies(19, 1) = "IDGDOCUMENT" : vDependencies(19, 2) = False
+					vDependencies(20, 0) = "VPIMadeOutDoc" : vDependencies(20, 1) = "IDGDOCUMENT" : vDependencies(20, 2) = False
+					vDependencies(21, 0) = "VPIMadeOutPenalty" : vDependencies(21, 1) = "IDGDOCUMENT" : vDependencies(21, 2) = False
+					vDependencies(22, 0) = "VPFlowRow" : vDependencies(22, 1) = "IDGDOCUMENT" : vDependencies(22, 2) = False
+					vDependencies(23, 0) = "VPFlowDoc" : vDependencies(23, 1) = "IDGDOCUMENT" : vDependencies(23, 2) = False
+					vDependencies(24, 0) = "VPSettlVoucher" : vDependencies(24, 1) = "IDGDOCUMENT" : vDependencies(24, 2) = False
+					vDependencies(25, 0) = "VPSettlDoc" : vDependencies(25, 1) = "IDGDOCUMENT" : vDependencies(25, 2) = False
+					vDependencies(26, 0) = "SAFBTransaction" : vDependencies(26, 1) = "IDSOURCEDOC" : vDependencies(26, 2) = False
+					vDependencies(27, 0) = "SAFBTransaction" : vDependencies(27, 1) = "IDGDOCUMENT" : vDependencies(27, 2) = False
+					vDependencies(28, 0) = "VPTelebankRow" : vDependencies(28, 1) = "IDGDOCUMENT" : vDependencies(28, 2) = False
+					vDependencies(29, 0) = "DOPosition" : vDependencies(29, 1) = "IDGDOCUMENT" : vDependencies(29, 2) = True
+					vDependencies(30, 0) = "DDStoreDRow" : vDependencies(30, 1) = "IDGDOCUMENT" : vDependencies(30, 2) = False
+					vDependencies(31, 0) = "DDStoreDRow" : vDependencies(31, 1) = "IDDOC" : vDependencies(31, 2) = False
+					vDependencies(32, 0) = "SAFNoteRow" : vDependencies(32, 1) = "IDGDOCUMENT" : vDependencies(32, 2) = False
+					vDependencies(33, 0) = "SAFNote" : vDependencies(33, 1) = "IDGDOCUMENT" : vDependencies(33, 2) = False
+					vDependencies(34, 0) = "GDDraft" : vDependencies(34, 1) = "IDCREATEDDOC1" : vDependencies(34, 2) = False
+					vDependencies(35, 0) = "GDDraft" : vDependencies(35, 1) = "IDCREATEDDOC2" : vDependencies(35, 2) = False
+					vDependencies(36, 0) = "BPGLedgerRow" : vDependencies(36, 1) = "IDGDOCUMENT" : vDependencies(36, 2) = False
+                    vDependencies(37, 0) = "VPIKMDInf" : vDependencies(37, 1) = "IDGDOCUMENT" : vDependencies(37, 2) = False
+                    Return vDependencies
 				Case ISAFObjectAttributeEnum.SAFErrorDescription
 					Return mErrorDescription
 				' These four attributes are answered here and never reach the base implementation.

@@ -2014,168 +2014,168 @@ Imports Mellaria.SAF.SAFTypeLibNET
                     SAF.ServFunctions.SAFServFunctions.ParamsValue(lParams, "Primary") = "IDREF"
                     Return lParams
                 Case ISAFObjectAttributeEnum.SAFDependencies
-                    Dim Attrs(,) As Object
+                    Dim lDependencies(,) As Object
 
                     ' Bounds are inclusive, so this gives 38 rows (0 to 37) of 3 columns: object
                     ' name, key column and a flag. Adding a row means raising 37. An object may
                     ' appear more than once with different key columns, as GDocRel does with
                     ' IDPREVDOC and IDNEXTDOC.
-                    ReDim Attrs(37, 2)
+                    ReDim lDependencies(37, 2)
 
-                    Attrs(0, 0) = "CADocRow"
-                    Attrs(0, 1) = "IDCADOCUMENT"
-                    Attrs(0, 2) = False
+                    lDependencies(0, 0) = "CADocRow"
+                    lDependencies(0, 1) = "IDCADOCUMENT"
+                    lDependencies(0, 2) = False
 
-                    Attrs(1, 0) = "GDPromptDate"
-                    Attrs(1, 1) = "IDCADOCUMENT"
-                    Attrs(1, 2) = False
+                    lDependencies(1, 0) = "GDPromptDate"
+                    lDependencies(1, 1) = "IDCADOCUMENT"
+                    lDependencies(1, 2) = False
 
-                    Attrs(2, 0) = "CPMovementRow"
-                    Attrs(2, 1) = "IDCADOCUMENT"
-                    Attrs(2, 2) = False
+                    lDependencies(2, 0) = "CPMovementRow"
+                    lDependencies(2, 1) = "IDCADOCUMENT"
+                    lDependencies(2, 2) = False
 
-                    Attrs(3, 0) = "VDVoucherRow"
-                    Attrs(3, 1) = "IDSOURCEDOC"
-                    Attrs(3, 2) = True
+                    lDependencies(3, 0) = "VDVoucherRow"
+                    lDependencies(3, 1) = "IDSOURCEDOC"
+                    lDependencies(3, 2) = True
 
-                    Attrs(4, 0) = "GRComment"
-                    Attrs(4, 1) = "IDGDOCUMENT"
-                    Attrs(4, 2) = False
+                    lDependencies(4, 0) = "GRComment"
+                    lDependencies(4, 1) = "IDGDOCUMENT"
+                    lDependencies(4, 2) = False
 
-                    Attrs(5, 0) = "GDocRel"
-                    Attrs(5, 1) = "IDPREVDOC"
-                    Attrs(5, 2) = False
+                    lDependencies(5, 0) = "GDocRel"
+                    lDependencies(5, 1) = "IDPREVDOC"
+                    lDependencies(5, 2) = False
 
-                    Attrs(6, 0) = "GDocRel"
-                    Attrs(6, 1) = "IDNEXTDOC"
-                    Attrs(6, 2) = False
+                    lDependencies(6, 0) = "GDocRel"
+                    lDependencies(6, 1) = "IDNEXTDOC"
+                    lDependencies(6, 2) = False
 
-                    Attrs(7, 0) = "GDTax"
-                    Attrs(7, 1) = "IDGDOCUMENT"
-                    Attrs(7, 2) = False
+                    lDependencies(7, 0) = "GDTax"
+                    lDependencies(7, 1) = "IDGDOCUMENT"
+                    lDependencies(7, 2) = False
 
-                    Attrs(8, 0) = "BBooking"
-                    Attrs(8, 1) = "IDDOC"
-                    Attrs(8, 2) = False
+                    lDependencies(8, 0) = "BBooking"
+                    lDependencies(8, 1) = "IDDOC"
+                    lDependencies(8, 2) = False
 
-                    Attrs(9, 0) = "BDBookingO"
-                    Attrs(9, 1) = "IDSOURCEDOC"
-                    Attrs(9, 2) = True
+                    lDependencies(9, 0) = "BDBookingO"
+                    lDependencies(9, 1) = "IDSOURCEDOC"
+                    lDependencies(9, 2) = True
 
-                    Attrs(10, 0) = "BTBooking"
-                    Attrs(10, 1) = "IDDOC"
-                    Attrs(10, 2) = False
+                    lDependencies(10, 0) = "BTBooking"
+                    lDependencies(10, 1) = "IDDOC"
+                    lDependencies(10, 2) = False
 
-                    Attrs(11, 0) = "BPBookingRow"
-                    Attrs(11, 1) = "IDDOC"
-                    Attrs(11, 2) = False
+                    lDependencies(11, 0) = "BPBookingRow"
+                    lDependencies(11, 1) = "IDDOC"
+                    lDependencies(11, 2) = False
 
-                    Attrs(12, 0) = "BPDaybookRow"
-                    Attrs(12, 1) = "IDGDOCUMENT"
-                    Attrs(12, 2) = False
+                    lDependencies(12, 0) = "BPDaybookRow"
+                    lDependencies(12, 1) = "IDGDOCUMENT"
+                    lDependencies(12, 2) = False
 
-                    Attrs(13, 0) = "VPBalanceVoucher"
-                    Attrs(13, 1) = "IDGDOCUMENT"
-                    Attrs(13, 2) = False
+                    lDependencies(13, 0) = "VPBalanceVoucher"
+                    lDependencies(13, 1) = "IDGDOCUMENT"
+                    lDependencies(13, 2) = False
 
-                    Attrs(14, 0) = "VPBalanceDoc"
-                    Attrs(14, 1) = "IDGDOCUMENT"
-                    Attrs(14, 2) = False
+                    lDependencies(14, 0) = "VPBalanceDoc"
+                    lDependencies(14, 1) = "IDGDOCUMENT"
+                    lDependencies(14, 2) = False
 
-                    Attrs(15, 0) = "VPIBalanceRow"
-                    Attrs(15, 1) = "IDGDOCUMENT"
-                    Attrs(15, 2) = False
+                    lDependencies(15, 0) = "VPIBalanceRow"
+                    lDependencies(15, 1) = "IDGDOCUMENT"
+                    lDependencies(15, 2) = False
 
-                    Attrs(16, 0) = "VPIBalanceDoc"
-                    Attrs(16, 1) = "IDGDOCUMENT"
-                    Attrs(16, 2) = False
+                    lDependencies(16, 0) = "VPIBalanceDoc"
+                    lDependencies(16, 1) = "IDGDOCUMENT"
+                    lDependencies(16, 2) = False
 
-                    Attrs(17, 0) = "VPIBalanceDoc"
-                    Attrs(17, 1) = "IDSOURCEDOC"
-                    Attrs(17, 2) = False
+                    lDependencies(17, 0) = "VPIBalanceDoc"
+                    lDependencies(17, 1) = "IDSOURCEDOC"
+                    lDependencies(17, 2) = False
 
-                    Attrs(18, 0) = "VPIBalanceDoc"
-                    Attrs(18, 1) = "IDSDINVOICE"
-                    Attrs(18, 2) = False
-
-
-                    Attrs(19, 0) = "VPIMadeOutVoucher"
-                    Attrs(19, 1) = "IDGDOCUMENT"
-                    Attrs(19, 2) = False
-
-                    Attrs(20, 0) = "VPIMadeOutDoc"
-                    Attrs(20, 1) = "IDGDOCUMENT"
-                    Attrs(20, 2) = False
+                    lDependencies(18, 0) = "VPIBalanceDoc"
+                    lDependencies(18, 1) = "IDSDINVOICE"
+                    lDependencies(18, 2) = False
 
 
-                    Attrs(21, 0) = "VPIMadeOutPenalty"
-                    Attrs(21, 1) = "IDGDOCUMENT"
-                    Attrs(21, 2) = False
+                    lDependencies(19, 0) = "VPIMadeOutVoucher"
+                    lDependencies(19, 1) = "IDGDOCUMENT"
+                    lDependencies(19, 2) = False
 
-                    Attrs(22, 0) = "VPFlowRow"
-                    Attrs(22, 1) = "IDGDOCUMENT"
-                    Attrs(22, 2) = False
+                    lDependencies(20, 0) = "VPIMadeOutDoc"
+                    lDependencies(20, 1) = "IDGDOCUMENT"
+                    lDependencies(20, 2) = False
 
 
-                    Attrs(23, 0) = "VPFlowDoc"
-                    Attrs(23, 1) = "IDGDOCUMENT"
-                    Attrs(23, 2) = False
+                    lDependencies(21, 0) = "VPIMadeOutPenalty"
+                    lDependencies(21, 1) = "IDGDOCUMENT"
+                    lDependencies(21, 2) = False
 
-                    Attrs(24, 0) = "VPSettlVoucher"
-                    Attrs(24, 1) = "IDGDOCUMENT"
-                    Attrs(24, 2) = False
+                    lDependencies(22, 0) = "VPFlowRow"
+                    lDependencies(22, 1) = "IDGDOCUMENT"
+                    lDependencies(22, 2) = False
 
-                    Attrs(25, 0) = "VPSettlDoc"
-                    Attrs(25, 1) = "IDGDOCUMENT"
-                    Attrs(25, 2) = False
 
-                    Attrs(26, 0) = "SAFBTransaction"
-                    Attrs(26, 1) = "IDSOURCEDOC"
-                    Attrs(26, 2) = False
+                    lDependencies(23, 0) = "VPFlowDoc"
+                    lDependencies(23, 1) = "IDGDOCUMENT"
+                    lDependencies(23, 2) = False
 
-                    Attrs(27, 0) = "SAFBTransaction"
-                    Attrs(27, 1) = "IDGDOCUMENT"
-                    Attrs(27, 2) = False
+                    lDependencies(24, 0) = "VPSettlVoucher"
+                    lDependencies(24, 1) = "IDGDOCUMENT"
+                    lDependencies(24, 2) = False
 
-                    Attrs(28, 0) = "VPTelebankRow"
-                    Attrs(28, 1) = "IDGDOCUMENT"
-                    Attrs(28, 2) = False
+                    lDependencies(25, 0) = "VPSettlDoc"
+                    lDependencies(25, 1) = "IDGDOCUMENT"
+                    lDependencies(25, 2) = False
 
-                    Attrs(29, 0) = "DOPosition"
-                    Attrs(29, 1) = "IDGDOCUMENT"
-                    Attrs(29, 2) = True
+                    lDependencies(26, 0) = "SAFBTransaction"
+                    lDependencies(26, 1) = "IDSOURCEDOC"
+                    lDependencies(26, 2) = False
 
-                    Attrs(30, 0) = "DDStoreDRow"
-                    Attrs(30, 1) = "IDGDOCUMENT"
-                    Attrs(30, 2) = False
+                    lDependencies(27, 0) = "SAFBTransaction"
+                    lDependencies(27, 1) = "IDGDOCUMENT"
+                    lDependencies(27, 2) = False
 
-                    Attrs(31, 0) = "DDStoreDRow"
-                    Attrs(31, 1) = "IDDOC"
-                    Attrs(31, 2) = False
+                    lDependencies(28, 0) = "VPTelebankRow"
+                    lDependencies(28, 1) = "IDGDOCUMENT"
+                    lDependencies(28, 2) = False
 
-                    Attrs(32, 0) = "SAFNoteRow"
-                    Attrs(32, 1) = "IDGDOCUMENT"
-                    Attrs(32, 2) = False
+                    lDependencies(29, 0) = "DOPosition"
+                    lDependencies(29, 1) = "IDGDOCUMENT"
+                    lDependencies(29, 2) = True
 
-                    Attrs(33, 0) = "SAFNote"
-                    Attrs(33, 1) = "IDGDOCUMENT"
-                    Attrs(33, 2) = False
+                    lDependencies(30, 0) = "DDStoreDRow"
+                    lDependencies(30, 1) = "IDGDOCUMENT"
+                    lDependencies(30, 2) = False
 
-                    Attrs(34, 0) = "GDDraft"
-                    Attrs(34, 1) = "IDCREATEDDOC1"
-                    Attrs(34, 2) = False
-                    Attrs(35, 0) = "GDDraft"
-                    Attrs(35, 1) = "IDCREATEDDOC2"
-                    Attrs(35, 2) = False
-                    Attrs(36, 0) = "BPGLedgerRow"
-                    Attrs(36, 1) = "IDGDOCUMENT"
-                    Attrs(36, 2) = False
+                    lDependencies(31, 0) = "DDStoreDRow"
+                    lDependencies(31, 1) = "IDDOC"
+                    lDependencies(31, 2) = False
 
-                    Attrs(37, 0) = "VPIKMDInf"
-                    Attrs(37, 1) = "IDGDOCUMENT"
-                    Attrs(37, 2) = False
+                    lDependencies(32, 0) = "SAFNoteRow"
+                    lDependencies(32, 1) = "IDGDOCUMENT"
+                    lDependencies(32, 2) = False
 
-                    Return Attrs
+                    lDependencies(33, 0) = "SAFNote"
+                    lDependencies(33, 1) = "IDGDOCUMENT"
+                    lDependencies(33, 2) = False
+
+                    lDependencies(34, 0) = "GDDraft"
+                    lDependencies(34, 1) = "IDCREATEDDOC1"
+                    lDependencies(34, 2) = False
+                    lDependencies(35, 0) = "GDDraft"
+                    lDependencies(35, 1) = "IDCREATEDDOC2"
+                    lDependencies(35, 2) = False
+                    lDependencies(36, 0) = "BPGLedgerRow"
+                    lDependencies(36, 1) = "IDGDOCUMENT"
+                    lDependencies(36, 2) = False
+
+                    lDependencies(37, 0) = "VPIKMDInf"
+                    lDependencies(37, 1) = "IDGDOCUMENT"
+                    lDependencies(37, 2) = False
+
+                    Return lDependencies
                 Case ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 ' These attributes are answered here and never reach mData.

@@ -2153,7 +2153,7 @@ Public Class CDRebuilding
     Private Property Attributes(ByVal index As SAFTypeLibNET.ISAFObjectAttributeEnum) As Object Implements SAFTypeLibNET.ISAFObject.Attributes
         Get
             Dim lParams As SAFParamsTypeLib.ISAFParams
-            Dim lDetailsConstraint(,) As Object
+            Dim lDependencies(,) As Object
             Select Case index
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SafObjectClusteredDef
                     ' Index definitions: three named single-field indexes, each called
@@ -2171,59 +2171,59 @@ Public Class CDRebuilding
                     ' add a member, raise the first bound; writing row 38 without doing so fails.
                     ' Each row holds the member object, the field in it that points to this
                     ' document, and a flag.
-                    ReDim lDetailsConstraint(37, 2)
-                    lDetailsConstraint(0, 0) = "CADocRow" : lDetailsConstraint(0, 1) = "IDCADOCUMENT" : lDetailsConstraint(0, 2) = False
-                    lDetailsConstraint(1, 0) = "GDPromptDate" : lDetailsConstraint(1, 1) = "IDCADOCUMENT" : lDetailsConstraint(1, 2) = False
-                    lDetailsConstraint(2, 0) = "CPMovementRow" : lDetailsConstraint(2, 1) = "IDCADOCUMENT" : lDetailsConstraint(2, 2) = False
+                    ReDim lDependencies(37, 2)
+                    lDependencies(0, 0) = "CADocRow" : lDependencies(0, 1) = "IDCADOCUMENT" : lDependencies(0, 2) = False
+                    lDependencies(1, 0) = "GDPromptDate" : lDependencies(1, 1) = "IDCADOCUMENT" : lDependencies(1, 2) = False
+                    lDependencies(2, 0) = "CPMovementRow" : lDependencies(2, 1) = "IDCADOCUMENT" : lDependencies(2, 2) = False
                     ' The third column is True only for VDVoucherRow, BDBookingO and DOPosition.
-                    lDetailsConstraint(3, 0) = "VDVoucherRow" : lDetailsConstraint(3, 1) = "IDSOURCEDOC" : lDetailsConstraint(3, 2) = True
+                    lDependencies(3, 0) = "VDVoucherRow" : lDependencies(3, 1) = "IDSOURCEDOC" : lDependencies(3, 2) = True
 
-                    lDetailsConstraint(4, 0) = "GRComment" : lDetailsConstraint(4, 1) = "IDGDOCUMENT" : lDetailsConstraint(4, 2) = False
+                    lDependencies(4, 0) = "GRComment" : lDependencies(4, 1) = "IDGDOCUMENT" : lDependencies(4, 2) = False
 
                     ' One object may take several rows with different key fields, as GDocRel,
                     ' VPIBalanceDoc, SAFBTransaction, DDStoreDRow and GDDraft do here.
-                    lDetailsConstraint(5, 0) = "GDocRel" : lDetailsConstraint(5, 1) = "IDPREVDOC" : lDetailsConstraint(5, 2) = False
-                    lDetailsConstraint(6, 0) = "GDocRel" : lDetailsConstraint(6, 1) = "IDNEXTDOC" : lDetailsConstraint(6, 2) = False
-                    lDetailsConstraint(7, 0) = "GDTax" : lDetailsConstraint(7, 1) = "IDGDOCUMENT" : lDetailsConstraint(7, 2) = False
-                    lDetailsConstraint(8, 0) = "BBooking" : lDetailsConstraint(8, 1) = "IDDOC" : lDetailsConstraint(8, 2) = False
-                    lDetailsConstraint(9, 0) = "BDBookingO" : lDetailsConstraint(9, 1) = "IDSOURCEDOC" : lDetailsConstraint(9, 2) = True
-                    lDetailsConstraint(10, 0) = "BTBooking" : lDetailsConstraint(10, 1) = "IDDOC" : lDetailsConstraint(10, 2) = False
-                    lDetailsConstraint(11, 0) = "BPBookingRow" : lDetailsConstraint(11, 1) = "IDDOC" : lDetailsConstraint(11, 2) = False
-                    lDetailsConstraint(12, 0) = "BPDaybookRow" : lDetailsConstraint(12, 1) = "IDGDOCUMENT" : lDetailsConstraint(12, 2) = False
-                    lDetailsConstraint(13, 0) = "VPBalanceVoucher" : lDetailsConstraint(13, 1) = "IDGDOCUMENT" : lDetailsConstraint(13, 2) = False
-                    lDetailsConstraint(14, 0) = "VPBalanceDoc" : lDetailsConstraint(14, 1) = "IDGDOCUMENT" : lDetailsConstraint(14, 2) = False
-                    lDetailsConstraint(15, 0) = "VPIBalanceRow" : lDetailsConstraint(15, 1) = "IDGDOCUMENT" : lDetailsConstraint(15, 2) = False
-                    lDetailsConstraint(16, 0) = "VPIBalanceDoc" : lDetailsConstraint(16, 1) = "IDGDOCUMENT" : lDetailsConstraint(16, 2) = False
-                    lDetailsConstraint(17, 0) = "VPIBalanceDoc" : lDetailsConstraint(17, 1) = "IDSOURCEDOC" : lDetailsConstraint(17, 2) = False
-                    lDetailsConstraint(18, 0) = "VPIBalanceDoc" : lDetailsConstraint(18, 1) = "IDSDINVOICE" : lDetailsConstraint(18, 2) = False
-                    lDetailsConstraint(19, 0) = "VPIMadeOutVoucher" : lDetailsConstraint(19, 1) = "IDGDOCUMENT" : lDetailsConstraint(19, 2) = False
-                    lDetailsConstraint(20, 0) = "VPIMadeOutDoc" : lDetailsConstraint(20, 1) = "IDGDOCUMENT" : lDetailsConstraint(20, 2) = False
-                    lDetailsConstraint(21, 0) = "VPIMadeOutPenalty" : lDetailsConstraint(21, 1) = "IDGDOCUMENT" : lDetailsConstraint(21, 2) = False
-                    lDetailsConstraint(22, 0) = "VPFlowRow" : lDetailsConstraint(22, 1) = "IDGDOCUMENT" : lDetailsConstraint(22, 2) = False
-                    lDetailsConstraint(23, 0) = "VPFlowDoc" : lDetailsConstraint(23, 1) = "IDGDOCUMENT" : lDetailsConstraint(23, 2) = False
-                    lDetailsConstraint(24, 0) = "VPSettlVoucher" : lDetailsConstraint(24, 1) = "IDGDOCUMENT" : lDetailsConstraint(24, 2) = False
-                    lDetailsConstraint(25, 0) = "VPSettlDoc" : lDetailsConstraint(25, 1) = "IDGDOCUMENT" : lDetailsConstraint(25, 2) = False
+                    lDependencies(5, 0) = "GDocRel" : lDependencies(5, 1) = "IDPREVDOC" : lDependencies(5, 2) = False
+                    lDependencies(6, 0) = "GDocRel" : lDependencies(6, 1) = "IDNEXTDOC" : lDependencies(6, 2) = False
+                    lDependencies(7, 0) = "GDTax" : lDependencies(7, 1) = "IDGDOCUMENT" : lDependencies(7, 2) = False
+                    lDependencies(8, 0) = "BBooking" : lDependencies(8, 1) = "IDDOC" : lDependencies(8, 2) = False
+                    lDependencies(9, 0) = "BDBookingO" : lDependencies(9, 1) = "IDSOURCEDOC" : lDependencies(9, 2) = True
+                    lDependencies(10, 0) = "BTBooking" : lDependencies(10, 1) = "IDDOC" : lDependencies(10, 2) = False
+                    lDependencies(11, 0) = "BPBookingRow" : lDependencies(11, 1) = "IDDOC" : lDependencies(11, 2) = False
+                    lDependencies(12, 0) = "BPDaybookRow" : lDependencies(12, 1) = "IDGDOCUMENT" : lDependencies(12, 2) = False
+                    lDependencies(13, 0) = "VPBalanceVoucher" : lDependencies(13, 1) = "IDGDOCUMENT" : lDependencies(13, 2) = False
+                    lDependencies(14, 0) = "VPBalanceDoc" : lDependencies(14, 1) = "IDGDOCUMENT" : lDependencies(14, 2) = False
+                    lDependencies(15, 0) = "VPIBalanceRow" : lDependencies(15, 1) = "IDGDOCUMENT" : lDependencies(15, 2) = False
+                    lDependencies(16, 0) = "VPIBalanceDoc" : lDependencies(16, 1) = "IDGDOCUMENT" : lDependencies(16, 2) = False
+                    lDependencies(17, 0) = "VPIBalanceDoc" : lDependencies(17, 1) = "IDSOURCEDOC" : lDependencies(17, 2) = False
+                    lDependencies(18, 0) = "VPIBalanceDoc" : lDependencies(18, 1) = "IDSDINVOICE" : lDependencies(18, 2) = False
+                    lDependencies(19, 0) = "VPIMadeOutVoucher" : lDependencies(19, 1) = "IDGDOCUMENT" : lDependencies(19, 2) = False
+                    lDependencies(20, 0) = "VPIMadeOutDoc" : lDependencies(20, 1) = "IDGDOCUMENT" : lDependencies(20, 2) = False
+                    lDependencies(21, 0) = "VPIMadeOutPenalty" : lDependencies(21, 1) = "IDGDOCUMENT" : lDependencies(21, 2) = False
+                    lDependencies(22, 0) = "VPFlowRow" : lDependencies(22, 1) = "IDGDOCUMENT" : lDependencies(22, 2) = False
+                    lDependencies(23, 0) = "VPFlowDoc" : lDependencies(23, 1) = "IDGDOCUMENT" : lDependencies(23, 2) = False
+                    lDependencies(24, 0) = "VPSettlVoucher" : lDependencies(24, 1) = "IDGDOCUMENT" : lDependencies(24, 2) = False
+                    lDependencies(25, 0) = "VPSettlDoc" : lDependencies(25, 1) = "IDGDOCUMENT" : lDependencies(25, 2) = False
 
-                    lDetailsConstraint(26, 0) = "SAFBTransaction" : lDetailsConstraint(26, 1) = "IDSOURCEDOC" : lDetailsConstraint(26, 2) = False
-                    lDetailsConstraint(27, 0) = "SAFBTransaction" : lDetailsConstraint(27, 1) = "IDGDOCUMENT" : lDetailsConstraint(27, 2) = False
+                    lDependencies(26, 0) = "SAFBTransaction" : lDependencies(26, 1) = "IDSOURCEDOC" : lDependencies(26, 2) = False
+                    lDependencies(27, 0) = "SAFBTransaction" : lDependencies(27, 1) = "IDGDOCUMENT" : lDependencies(27, 2) = False
 
-                    lDetailsConstraint(28, 0) = "VPTelebankRow" : lDetailsConstraint(28, 1) = "IDGDOCUMENT" : lDetailsConstraint(28, 2) = False
+                    lDependencies(28, 0) = "VPTelebankRow" : lDependencies(28, 1) = "IDGDOCUMENT" : lDependencies(28, 2) = False
 
-                    lDetailsConstraint(29, 0) = "DOPosition" : lDetailsConstraint(29, 1) = "IDGDOCUMENT" : lDetailsConstraint(29, 2) = True
+                    lDependencies(29, 0) = "DOPosition" : lDependencies(29, 1) = "IDGDOCUMENT" : lDependencies(29, 2) = True
 
-                    lDetailsConstraint(30, 0) = "DDStoreDRow" : lDetailsConstraint(30, 1) = "IDGDOCUMENT" : lDetailsConstraint(30, 2) = False
-                    lDetailsConstraint(31, 0) = "DDStoreDRow" : lDetailsConstraint(31, 1) = "IDDOC" : lDetailsConstraint(31, 2) = False
+                    lDependencies(30, 0) = "DDStoreDRow" : lDependencies(30, 1) = "IDGDOCUMENT" : lDependencies(30, 2) = False
+                    lDependencies(31, 0) = "DDStoreDRow" : lDependencies(31, 1) = "IDDOC" : lDependencies(31, 2) = False
 
-                    lDetailsConstraint(32, 0) = "SAFNoteRow" : lDetailsConstraint(32, 1) = "IDGDOCUMENT" : lDetailsConstraint(32, 2) = False
-                    lDetailsConstraint(33, 0) = "SAFNote" : lDetailsConstraint(33, 1) = "IDGDOCUMENT" : lDetailsConstraint(33, 2) = False
+                    lDependencies(32, 0) = "SAFNoteRow" : lDependencies(32, 1) = "IDGDOCUMENT" : lDependencies(32, 2) = False
+                    lDependencies(33, 0) = "SAFNote" : lDependencies(33, 1) = "IDGDOCUMENT" : lDependencies(33, 2) = False
 
-                    lDetailsConstraint(34, 0) = "GDDraft" : lDetailsConstraint(34, 1) = "IDCREATEDDOC1" : lDetailsConstraint(34, 2) = False
-                    lDetailsConstraint(35, 0) = "GDDraft" : lDetailsConstraint(35, 1) = "IDCREATEDDOC2" : lDetailsConstraint(35, 2) = False
+                    lDependencies(34, 0) = "GDDraft" : lDependencies(34, 1) = "IDCREATEDDOC1" : lDependencies(34, 2) = False
+                    lDependencies(35, 0) = "GDDraft" : lDependencies(35, 1) = "IDCREATEDDOC2" : lDependencies(35, 2) = False
 
-                    lDetailsConstraint(36, 0) = "BPGLedgerRow" : lDetailsConstraint(36, 1) = "IDGDOCUMENT" : lDetailsConstraint(36, 2) = False
-                    lDetailsConstraint(37, 0) = "VPIKMDInf" : lDetailsConstraint(37, 1) = "IDGDOCUMENT" : lDetailsConstraint(37, 2) = False
+                    lDependencies(36, 0) = "BPGLedgerRow" : lDependencies(36, 1) = "IDGDOCUMENT" : lDependencies(36, 2) = False
+                    lDependencies(37, 0) = "VPIKMDInf" : lDependencies(37, 1) = "IDGDOCUMENT" : lDependencies(37, 2) = False
 
-                    Return lDetailsConstraint
+                    Return lDependencies
                 Case SAFTypeLibNET.ISAFObjectAttributeEnum.SAFErrorDescription
                     Return mErrorDescription
                 ' These three answers are fixed here and never taken from mData, whatever mData

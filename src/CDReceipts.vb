@@ -2179,15 +2179,15 @@ Public Class CDReceipts
                 mData.Field(pIndex) = Value
             ElseIf InStr(1, pIndex, ".") > 0 Then
                 Dim lDotIndex As Integer
-                Dim lField As ISAFObject
+                Dim lLinkObject As ISAFObject
 
                 ' SAFObjectSplitFields is switched on for mData before the linked object is changed, and
                 ' this code never switches it off again.
                 mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectSplitFields, True)
 
                 lDotIndex = InStr(1, pIndex, ".")
-                lField = mData.Field(Left(pIndex, lDotIndex - 1))
-                lField.Field(Mid(pIndex, lDotIndex + 1)) = Value
+                lLinkObject = mData.Field(Left(pIndex, lDotIndex - 1))
+                lLinkObject.Field(Mid(pIndex, lDotIndex + 1)) = Value
             Else
                 mData.let_Field(pIndex, Value)
             End If
