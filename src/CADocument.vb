@@ -48,7 +48,7 @@ Public Class CADocument
             Err.Clear()
             Err.Source = "SAFServer"
             Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
-            Err.Raise(-2147220892)
+            Err.Raise(vbObjectError + 612)
         End If
         ' The ID goes through CInt before it is put into the SQL text, so only a number can reach
         ' the query. A null or non-numeric ID raises here, before any query runs.
@@ -74,7 +74,7 @@ Public Class CADocument
             ' name of the CADocRow table.
             Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & _
                 " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
-            Err.Raise(-2147220979)
+            Err.Raise(vbObjectError + 525)
         End If
         objAux = Nothing
     End Sub

@@ -39,7 +39,7 @@ Public Class CDAmortizing
             Err.Clear()
             Err.Source = "SAFServer"
             Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
-            Err.Raise(-2147220892)
+            Err.Raise(vbObjectError + 612)
         End If
 		
 		Dim rs As ISAFObject
@@ -52,7 +52,7 @@ Public Class CDAmortizing
 			Err.Clear()
 			Err.Source = "SAFServer"
 			Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
-			Err.Raise(-2147220979)
+			Err.Raise(vbObjectError + 525)
 		End If
 		rs = Nothing
 	End Sub
@@ -278,8 +278,7 @@ Public Class CDAmortizing
             PrevDocDate = PrevDocDate.AddDays(1 - PrevDocDate.Day)
             CADocumentRowRS = Nothing
         Else
-            Dim Tmp As Date = CADocumentRowRS.Field("DDate")
-            PrevDocDate = Tmp.AddDays(1)
+            PrevDocDate = CDate(CADocumentRowRS.Field("DDate")).AddDays(1)
         End If
 
         ' Repeats the derivation above with the same queries; PrevDocDate from this pass is the
@@ -301,8 +300,7 @@ Public Class CDAmortizing
             PrevDocDate = PrevDocDate.AddDays(1 - PrevDocDate.Day)
             CADocumentRowRS = Nothing
         Else
-            Dim Tmp As Date = CADocumentRowRS.Field("DDate")
-            PrevDocDate = Tmp.AddDays(1)
+            PrevDocDate = CDate(CADocumentRowRS.Field("DDate")).AddDays(1)
         End If
 
         If Not CallBack Is Nothing Then

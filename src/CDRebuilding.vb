@@ -54,7 +54,7 @@ Public Class CDRebuilding
             Err.Description = mSAFConnect.Parent.Translate("Err_DeleteCertifiedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             ' The number becomes Err.Number for the caller; Source and Description must be set
             ' before this line, because Raise ends the procedure.
-            Err.Raise(-2147220892)
+            Err.Raise(vbObjectError + 612)
         End If
 
         ' A document may be deleted only while it is still the latest movement for every asset it
@@ -79,7 +79,7 @@ Public Class CDRebuilding
             Err.Description = mSAFConnect.Parent.Translate("Err_ExistsLinkedDoc", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault) & " " & mSAFConnect.Parent.Translate("CADocRow", SAFLanguageEnum.lUser, SAFLanguageEnum.lDefault)
             ' Err.Raise propagates out of OnDelete into Delete, so mData.Delete is never reached.
             ' This number becomes the Err.Number seen by whoever called Delete.
-            Err.Raise(-2147220979)
+            Err.Raise(vbObjectError + 525)
         End If
 
         lCADocRows = Nothing

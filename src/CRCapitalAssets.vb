@@ -51,8 +51,6 @@ Implements ISAFObject
       End If
     End If
 
-    Dim strExecute As String
-    strExecute = name
     ' The inner Execute always receives 0 as its ID. Any ID travels only inside params.
     Return mData.Execute(name, params, 0)
   End Function
