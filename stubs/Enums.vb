@@ -1,5 +1,5 @@
-' Stand-in for the host's type library: its enums. Each file in src/ names a member in its own way;
-' the aliases of one member share its value.
+' Stand-in for the host's type library: its enums. Where the files in src/ name a member in their
+' own ways, the aliases share its value.
 Namespace Mellaria.SAF.SAFTypeLibNET
 
     Public Enum SAFDataType
