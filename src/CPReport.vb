@@ -63,9 +63,9 @@ Public Class CPReport
         Dim DateFilterX As String = ""
         Dim R_LValue As Object
         Dim LastDate As Date
-        Dim Buf1 As String
+        Dim IDs As String
         Dim NewRec As Boolean
-        Dim I As String
+        Dim FieldName As String
         Dim Buf As String
         Dim MonthsLeft As Double
         Dim CADocRowRS As ISAFObject
@@ -129,53 +129,53 @@ Public Class CPReport
             For Each Fld In Flds
                 ' Names are upper-cased, and Option Compare Text makes the comparisons below
                 ' case-insensitive, so mixed-case literals match names such as CRCASSETSIDS.
-                I = UCase(Fld.Name)
+                FieldName = UCase(Fld.Name)
                 ' Record links and system fields are skipped. Every other field whose name ends in IDs
                 ' is normalized by IDList; the rest, and an empty list, add no filter.
-                If (Fld.FType <> SAFDataType.saFld_RECORD) And Not (I = "ID") And Not (I = "SYS_FLAGS") And Not (I = "DocDate") And Not (I = "IDSAFUSER") And Not (I = "IDSAFShortCut") And Not (I = "IDSAFForms") Then
-                    Buf1 = If(Right(I, 3) = "IDs", IDList(Trim(.Field(I))), "")
-                    If Buf1 <> "" Then
+                If (Fld.FType <> SAFDataType.saFld_RECORD) And Not (FieldName = "ID") And Not (FieldName = "SYS_FLAGS") And Not (FieldName = "DocDate") And Not (FieldName = "IDSAFUSER") And Not (FieldName = "IDSAFShortCut") And Not (FieldName = "IDSAFForms") Then
+                    IDs = If(Right(FieldName, 3) = "IDs", IDList(Trim(.Field(FieldName))), "")
+                    If IDs <> "" Then
                         ' Named fields are tested before the generic suffixes, and "CatIDs" before
                         ' "IDs", because each of these names would also match a shorter suffix.
-                        If I = "CRCAssetsIDs" Then
-                            AssetFilter = AssetFilter & " AND R.IDCRCapitalAssets IN (" & Buf1 & ")"
-                            AssetFilterX = AssetFilterX & " AND X.IDCRCapitalAssets IN (" & Buf1 & ")"
-                        ElseIf I = "WorkerIDs" Or I = "EREmployeeIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiverWorker IN (" & Buf1 & ")"
-                        ElseIf I = "DRStoreIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiverStore IN (" & Buf1 & ")"
-                        ElseIf I = "GRProjectIDs" Then
-                            ReceiverFilter = ReceiverFilter & "  AND R.IDReceiverProject IN (" & Buf1 & ")"
-                        ElseIf I = "GRDepartmentIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiverDepartment IN (" & Buf1 & ")"
-                        ElseIf I = "PartnerIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND D.IDPartner IN (" & Buf1 & ")"
-                        ElseIf I = "GRCompanyIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND D.IDGRCompany IN (" & Buf1 & ")"
-                        ElseIf I = "GRArticleIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiverArticle IN (" & Buf1 & ")"
-                        ElseIf I = "CRCAssetsCatIDs" Then
+                        If FieldName = "CRCAssetsIDs" Then
+                            AssetFilter = AssetFilter & " AND R.IDCRCapitalAssets IN (" & IDs & ")"
+                            AssetFilterX = AssetFilterX & " AND X.IDCRCapitalAssets IN (" & IDs & ")"
+                        ElseIf FieldName = "WorkerIDs" Or FieldName = "EREmployeeIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiverWorker IN (" & IDs & ")"
+                        ElseIf FieldName = "DRStoreIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiverStore IN (" & IDs & ")"
+                        ElseIf FieldName = "GRProjectIDs" Then
+                            ReceiverFilter = ReceiverFilter & "  AND R.IDReceiverProject IN (" & IDs & ")"
+                        ElseIf FieldName = "GRDepartmentIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiverDepartment IN (" & IDs & ")"
+                        ElseIf FieldName = "PartnerIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND D.IDPartner IN (" & IDs & ")"
+                        ElseIf FieldName = "GRCompanyIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND D.IDGRCompany IN (" & IDs & ")"
+                        ElseIf FieldName = "GRArticleIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiverArticle IN (" & IDs & ")"
+                        ElseIf FieldName = "CRCAssetsCatIDs" Then
                             ' No X clause is added here. The X rows are joined to R on the same
                             ' ID, so R's clause already limits them.
-                            AssetFilter = AssetFilter & " AND EXISTS (SELECT * FROM CRCapitalAssets CRA WHERE CRA.ID=R.IDCRCapitalAssets AND CRA.IDCRCapitalAssetsCat IN (" & Buf1 & "))"
-                        ElseIf I = "WorkerCatIDs" Or I = "EREmployeeCatIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM EREmployeeCatRel ECR WHERE ECR.IDEREmployee=R.IDReceiverWorker AND ECR.IDEREmployeeCat IN (" & Buf1 & "))"
-                        ElseIf I = "PartnerCatIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRCompanyCatRel PCR WHERE PCR.IDGRCompany=D.IDPartner AND PCR.IDGRCompanyCat IN (" & Buf1 & "))"
-                        ElseIf I = "GRCompanyCatIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRCompanyCatRel GCR WHERE GCR.IDGRCompany=D.IDGRCompany AND GCR.IDGRCompanyCat IN (" & Buf1 & "))"
-                        ElseIf I = "DRStoreCatIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM DRStoreCatRel SCR WHERE SCR.IDDRStore=R.IDReceiverStore AND SCR.IDDRStoreCat IN (" & Buf1 & "))"
-                        ElseIf I = "GRProjectCatIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRProjectCatRel PrCR WHERE PrCR.IDGRProject=R.IDReceiverProject AND PrCR.IDGRProjectCat IN (" & Buf1 & "))"
-                        ElseIf I = "GRDepartmentCatIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRDepartmentCatRel DCR WHERE DCR.IDGRDepartment=R.IDReceiverDepartment AND DCR.IDGRDepartmentCat IN (" & Buf1 & "))"
-                        ElseIf I = "GRArticleCatIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRArticleCatRel ACR WHERE ACR.IDGRArticle=R.IDReceiverArticle AND ACR.IDGRArticleCat IN (" & Buf1 & "))"
-                        ElseIf Right(I, 6) = "CatIDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM " & Left(I, Len(I) - 6) & "CatRel CR" & CStr(R) & " WHERE CR" & CStr(R) & ".ID" & Left(I, Len(I) - 6) & "=R.IDReceiver" & Left(I, Len(I) - 6) & " AND CR" & CStr(R) & ".ID" & Left(I, Len(I) - 6) & "Cat IN (" & Buf1 & "))"
-                        ElseIf Right(I, 3) = "IDs" Then
-                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiver" & Left(I, Len(I) - 3) & " IN (" & Buf1 & ")"
+                            AssetFilter = AssetFilter & " AND EXISTS (SELECT * FROM CRCapitalAssets CRA WHERE CRA.ID=R.IDCRCapitalAssets AND CRA.IDCRCapitalAssetsCat IN (" & IDs & "))"
+                        ElseIf FieldName = "WorkerCatIDs" Or FieldName = "EREmployeeCatIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM EREmployeeCatRel ECR WHERE ECR.IDEREmployee=R.IDReceiverWorker AND ECR.IDEREmployeeCat IN (" & IDs & "))"
+                        ElseIf FieldName = "PartnerCatIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRCompanyCatRel PCR WHERE PCR.IDGRCompany=D.IDPartner AND PCR.IDGRCompanyCat IN (" & IDs & "))"
+                        ElseIf FieldName = "GRCompanyCatIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRCompanyCatRel GCR WHERE GCR.IDGRCompany=D.IDGRCompany AND GCR.IDGRCompanyCat IN (" & IDs & "))"
+                        ElseIf FieldName = "DRStoreCatIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM DRStoreCatRel SCR WHERE SCR.IDDRStore=R.IDReceiverStore AND SCR.IDDRStoreCat IN (" & IDs & "))"
+                        ElseIf FieldName = "GRProjectCatIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRProjectCatRel PrCR WHERE PrCR.IDGRProject=R.IDReceiverProject AND PrCR.IDGRProjectCat IN (" & IDs & "))"
+                        ElseIf FieldName = "GRDepartmentCatIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRDepartmentCatRel DCR WHERE DCR.IDGRDepartment=R.IDReceiverDepartment AND DCR.IDGRDepartmentCat IN (" & IDs & "))"
+                        ElseIf FieldName = "GRArticleCatIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM GRArticleCatRel ACR WHERE ACR.IDGRArticle=R.IDReceiverArticle AND ACR.IDGRArticleCat IN (" & IDs & "))"
+                        ElseIf Right(FieldName, 6) = "CatIDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND EXISTS (SELECT * FROM " & Left(FieldName, Len(FieldName) - 6) & "CatRel CR" & CStr(R) & " WHERE CR" & CStr(R) & ".ID" & Left(FieldName, Len(FieldName) - 6) & "=R.IDReceiver" & Left(FieldName, Len(FieldName) - 6) & " AND CR" & CStr(R) & ".ID" & Left(FieldName, Len(FieldName) - 6) & "Cat IN (" & IDs & "))"
+                        ElseIf Right(FieldName, 3) = "IDs" Then
+                            ReceiverFilter = ReceiverFilter & " AND R.IDReceiver" & Left(FieldName, Len(FieldName) - 3) & " IN (" & IDs & ")"
                         End If
                     End If
                 End If
