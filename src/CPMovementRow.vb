@@ -52,8 +52,8 @@ Imports Mellaria.SAF.ServFunctions
             With field
                 .Name = "ID"
                 .FType = SAFDataType.SAFInteger
-                ' ID is the only field with the primary index. Keep it consistent with the "Clustered"
-                ' and "Primary" entries in Attributes.
+                ' ID is the only field with the primary index. Keep it consistent with the
+                ' "Clustered" and "Primary" entries in Attributes.
                 .Attributes(ISAFFieldAttributeEnum.SAFPrimaryKey) = True
                 .Attributes(ISAFFieldAttributeEnum.SAFNotNull) = True
                 .IndexType = IndexTypeEnum.SAFPrimary
