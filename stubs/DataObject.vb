@@ -499,8 +499,7 @@ Namespace Mellaria.SAF.Host
             Select Case f.FType
                 Case SAFDataType.SAFFlags, SAFDataType.SAFInteger : Return "integer"
                 Case SAFDataType.SAFDouble : Return "numeric(19,6)"
-                Case SAFDataType.SAFCurrency : Return "numeric(19,4)"
-                Case SAFDataType.SAFPercent : Return "numeric(19,4)"
+                Case SAFDataType.SAFCurrency, SAFDataType.SAFPercent : Return "numeric(19,4)"
                 Case SAFDataType.IT_NUMERIC : Return "numeric(19,5)"
                 Case SAFDataType.SAFDate : Return "timestamp"
                 Case SAFDataType.SAFBoolean : Return "boolean"
